@@ -9,7 +9,7 @@ Public Class Cadenas
 
         If IsDate(dtFechaI) Then
             dtFechaI = DateValue(dtFechaI)
-            Dia = Day(dtFechaI)
+            Dia = DateAndTime.Day(dtFechaI)
             Mes = Month(dtFechaI)
             Anio = Year(dtFechaI)
             If Not IsDate(dtFechaF) Then
@@ -20,7 +20,7 @@ Public Class Cadenas
         Dim DiaF As Byte, MesF As Byte, AnioF As Integer
         If IsDate(dtFechaF) Then
             dtFechaF = DateValue(dtFechaF)
-            DiaF = Day(dtFechaF)
+            DiaF = DateAndTime.Day(dtFechaF)
             MesF = Month(dtFechaF)
             AnioF = Year(dtFechaF)
             If Not IsDate(dtFechaI) Then
