@@ -12,11 +12,12 @@ Public Class Conexion
         End Get
     End Property
 
+    ' The wide form keeps the attributes whole: an ANSI string ends at its first Chr(0) under Mono.
     Private Declare Function SQLConfigDataSource _
-    Lib "ODBCCP32.DLL" (ByVal hwndParent As Integer, _
+    Lib "ODBCCP32.DLL" Alias "SQLConfigDataSourceW" (ByVal hwndParent As Integer, _
                         ByVal fRequest As Integer, _
-                        ByVal lpszDriver As String, _
-                        ByVal lpszAttributes As String) As Integer
+                        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpszDriver As String, _
+                        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpszAttributes As String) As Integer
 
 
     Private Enum Direcs As Byte

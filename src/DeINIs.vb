@@ -4,16 +4,18 @@ Imports Microsoft.VisualBasic.FileSystem
 Public Class DeINIs
 
     'API de Windows para lectura de INIS
-    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String,
-                                        ByVal lpKeyName As String,
-                                        ByVal lpDefault As String,
+    ' Only the returned text is copied back: an input copied back is cut at its character count,
+    ' which breaks a non-ASCII section or key such as "Conexión" under Mono.
+    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationName As String,
+                                        <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String,
+                                        <MarshalAs(UnmanagedType.LPStr)> ByVal lpDefault As String,
                                         ByVal lpReturnedString As String,
                                         ByVal nSize As Integer,
-                                        ByVal lpFileName As String) As Integer
-    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String,
-                                        ByVal lpKeyName As String,
-                                        ByVal lpString As String,
-                                        ByVal lpFileName As String) As Integer
+                                        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
+    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationName As String,
+                                        <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String,
+                                        <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String,
+                                        <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
 
     Private Sub TrataDatos(ByRef stSeccion As String, ByRef stDatoLlave As String, ByRef stArchivo As String)
         stSeccion = Trim(stSeccion)
@@ -70,7 +72,7 @@ Public Class DeINIs
         Dim nuTamano As Integer, stTexto As String
         TrataDatos(stSeccion, stDatoLlave, stArchivo)
         stTexto = New String(Chr(0), 255)
-        nuTamano = GetPrivateProfileString(stSeccion, stDatoLlave, Nothing, stTexto, 255, stArchivo)
+        nuTamano = GetPrivateProfileString(stSeccion, stDatoLlave, "", stTexto, 255, stArchivo)
         If nuTamano Then
             stTexto = Left$(stTexto, nuTamano)
         Else

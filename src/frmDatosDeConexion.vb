@@ -142,7 +142,7 @@ Public Class frmDatosDeConexion
         PasarAqui()
         ' The DSN is registered without a database so the server connection can open even when the
         ' database does not exist yet. The second PasarAqui restores cMiBase from the text box.
-        deBdD.cMiBase = Nothing
+        deBdD.cMiBase = ""
         obConexion.GuardaEnODBCs(deBdD, "Software\ODBC\ODBC.INI\myodbc3-test")
         PasarAqui()
 
