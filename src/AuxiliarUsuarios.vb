@@ -397,12 +397,12 @@ Public Class AuxiliarUsuarios
                     'crear usuario supervisor
                     Dim Cual As New AuxiliarUsuarios
                     'debe existir este usuario por default, que solo sirve para admin
-                    .AgregaCampo("Usuario", Cual.EscribeUsuario("SUPERVISOR"))
-                    .AgregaCampo("Nombre", Cual.EscribeNombre("ADMINISTRADOR DEL SISTEMA"))
-                    .AgregaCampo("Codigo", Cual.EscribePassword("SUPERVISOR"))
+                    .AgregaCampo("Usuario", Cual.EscribeUsuario("SUPERVISOR"), Nothing)
+                    .AgregaCampo("Nombre", Cual.EscribeNombre("ADMINISTRADOR DEL SISTEMA"), Nothing)
+                    .AgregaCampo("Codigo", Cual.EscribePassword("SUPERVISOR"), Nothing)
                     Dim shModulos As New String("S"c, shNumeroModulos)
-                    .AgregaCampo("Modulos", Cual.EscribeModulos(shModulos))
-                    .AgregaCampo("MasDatos", Cual.EscribeUsuario(Nothing))
+                    .AgregaCampo("Modulos", Cual.EscribeModulos(shModulos), Nothing)
+                    .AgregaCampo("MasDatos", Cual.EscribeUsuario(Nothing), Nothing)
                     .AgregarRegistro(dbLocal, "usuarios")
                     Cual = Nothing
                 End If

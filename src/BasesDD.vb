@@ -327,7 +327,7 @@ Public Class BasesDD
 			largo = filestream.Length
 			stream.SetLength(largo)
 			filestream.Read(stream.GetBuffer, 0, largo)
-			MyData = stream.GetBuffer
+			MyData = stream.ToArray
 
 			stream.Flush()
 			filestream.Close()

@@ -40,6 +40,14 @@ Public Module Ayudantes
         cnn.Close()
     End Function
 
+    Public Function Fila(ByVal deBdD As BasesDD, ByVal Consulta As String) As DataRow
+        Dim Tabla As New DataTable, cnn As New Odbc.OdbcConnection
+        Assert.True(deBdD.AbrirBdD(cnn, deBdD, Nothing, False))
+        Call New Odbc.OdbcDataAdapter(Consulta, cnn).Fill(Tabla)
+        cnn.Close()
+        Return Tabla.Rows(0)
+    End Function
+
     Public Function ArchivoTemporal(ByVal Extension As String) As String
         Return IO.Path.Combine(IO.Path.GetTempPath(), "pelmedex-" & Guid.NewGuid.ToString("N") & Extension)
     End Function
