@@ -16,7 +16,7 @@ Public Class Plugins
 ARepetir:
         bytRetCode = 1
 
-        deBaseDD.cPuerto = CInt(losINIs.LeerInicialesDelIni(cTitulo, "Puerto", 3306.ToString, cElINI))
+        deBaseDD.cPuerto = CInt(SuModulo.DEncriptar(losINIs.LeerInicialesDelIni(cTitulo, "Puerto", SuModulo.DEncriptar(3306.ToString, True, True), cElINI), False, True))
         deBaseDD.cPassword = SuModulo.DEncriptar(losINIs.LeerInicialesDelIni(cTitulo, _
                                                                              "Contraseña", _
                                                                              SuModulo.DEncriptar("DATO VACIO", True, True), _
@@ -29,12 +29,12 @@ ARepetir:
                                                                             SuModulo.DEncriptar("root", True, True), _
                                                                             cElINI), False, True)
         deBaseDD.cRuta = SuModulo.DEncriptar(losINIs.LeerInicialesDelIni(cTitulo, _
-                                                                         "Servidor", _
+                                                                         "Ruta", _
                                                                          SuModulo.DEncriptar("localhost", True, True), _
                                                                          cElINI), False, True)
 
 
-        deBaseDD.cMiBase = losINIs.LeerInicialesDelIni(cTitulo, "Base de datos a usar", deBaseDD.cMiBase, cElINI)
+        deBaseDD.cMiBase = SuModulo.DEncriptar(losINIs.LeerInicialesDelIni(cTitulo, "Base de datos a usar", SuModulo.DEncriptar(deBaseDD.cMiBase, True, True), cElINI), False, True)
 
 
         If deBaseDD.AbrirBdD(elODBC, deBaseDD, deBaseDD.cMiBase, False) Then

@@ -56,6 +56,15 @@ Public Module Ayudantes
         Return Contenedor.Controls.Find(Nombre, True)(0)
     End Function
 
+    ''' <summary>Fills frmDatosDeConexion with this machine's server and the given password and database.</summary>
+    Public Sub Llenar(ByVal Dialogo As Form, ByVal Contraseña As String, ByVal Base As String)
+        Control(Of TextBox)(Dialogo, "txtServidor").Text = Servidor
+        Control(Of TextBox)(Dialogo, "txtUsuario").Text = Usuario
+        Control(Of TextBox)(Dialogo, "txtPassword").Text = Contraseña
+        Control(Of TextBox)(Dialogo, "txtPuerto").Text = "3306"
+        Control(Of TextBox)(Dialogo, "txtBaseDD").Text = Base
+    End Sub
+
     Public Sub Pulsar(ByVal Contenedor As Control, ByVal Boton As String)
         Control(Of Button)(Contenedor, Boton).PerformClick()
     End Sub
@@ -75,6 +84,8 @@ Public Class Ventanas
         If Pasos.Count = 0 Then Titulos.Clear()
         Pasos.Enqueue(New KeyValuePair(Of String, Action(Of Form))(Tipo, Accion))
         If Reloj Is Nothing Then Reloj = New Timer With {.Interval = 150}
+        ' Restarted so that it ticks on this test's thread
+        Reloj.Stop()
         Reloj.Start()
     End Sub
 

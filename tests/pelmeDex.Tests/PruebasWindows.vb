@@ -17,14 +17,6 @@ Public Class PruebasWindows
         Assert.Null(DeIni.LeeIni("Conexión", "Vacio", Ini))
     End Sub
 
-    Private Sub Llenar(ByVal Dialogo As Form, ByVal Contraseña As String, ByVal Base As String)
-        Control(Of TextBox)(Dialogo, "txtServidor").Text = Servidor
-        Control(Of TextBox)(Dialogo, "txtUsuario").Text = Usuario
-        Control(Of TextBox)(Dialogo, "txtPassword").Text = Contraseña
-        Control(Of TextBox)(Dialogo, "txtPuerto").Text = "3306"
-        Control(Of TextBox)(Dialogo, "txtBaseDD").Text = Base
-    End Sub
-
     <Fact>
     Public Sub Conectar_PideLosDatosSinServidorLosGrabaCifradosYCreaLaBase()
         Dim Ini As String = ArchivoTemporal(".ini"), Conex As New Conexion
