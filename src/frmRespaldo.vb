@@ -117,7 +117,8 @@ Public Class frmRespaldo
                 elstring &= " --user=" & ArgumentoCitado(mvBdD.cUsuario)
                 ' An empty password leaves out the --password option.
                 If mvBdD.cPassword <> Nothing Then elstring &= " --password=" & ArgumentoCitado(mvBdD.cPassword)
-                elstring &= Space(1) & ArgumentoCitado(mvArespaldar) & " -r " & Chr(34) & mvRutaResp & mvNombreArch & mvTipoArch & Chr(34)
+                ' The other program gets the path with this system's separator: MONO_IOMAP maps "\" only in this program's own file calls.
+                elstring &= Space(1) & ArgumentoCitado(mvArespaldar) & " -r " & Chr(34) & Replace(mvRutaResp & mvNombreArch & mvTipoArch, "\", IO.Path.DirectorySeparatorChar) & Chr(34)
                 ' Stays 0 unless Ejecutar catches an exception and sets 3.
                 byRetorno = 0  'Sin error, espera respuesta REAL del proceso ejecutado
                 PonerAviso("Respaldando " & mvArespaldar)

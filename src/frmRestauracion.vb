@@ -39,7 +39,8 @@ Partial Public Class frmRestauracion
         pro.StartInfo.RedirectStandardOutput = True
         pro.StartInfo.RedirectStandardInput = True
         pro.StartInfo.UseShellExecute = False
-        pro.StartInfo.WorkingDirectory = mvRutaApp
+        ' The other program gets the folder with this system's separator, as MONO_IOMAP does not reach it.
+        pro.StartInfo.WorkingDirectory = Replace(mvRutaApp, "\", IO.Path.DirectorySeparatorChar)
         pro.StartInfo.FileName = RutaEjecutable(comando)
         pro.StartInfo.Arguments = argumento
 
