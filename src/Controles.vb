@@ -81,8 +81,11 @@ Public Class Controles
     End Sub
 
     Public Sub ResaltaMaskEdit(ByVal mkeFecha As MaskedTextBox, Optional ByVal stMascara As String = "00/00/0000", Optional ByVal stFormato As String = "dd/MM/yyyy")
-        If IsDate(mkeFecha.Text) Then mkeFecha.Text = Format(DateValue(mkeFecha.Text), stFormato)
+        ' The text goes back after the mask: Mono's MaskedTextBox empties it when the mask changes.
+        Dim stTexto As String = mkeFecha.Text
+        If IsDate(stTexto) Then stTexto = Format(DateValue(stTexto), stFormato)
         PonerMascara(mkeFecha, stMascara)
+        mkeFecha.Text = stTexto
         mkeFecha.SelectAll()
     End Sub
 
