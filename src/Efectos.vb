@@ -47,8 +47,9 @@ Public Class Efectos
             Empleo.FillRectangle(GradBrush, Area)
             Empleo.DrawRectangle(Guia, Area)
 
+            ' The Graphics belongs to the paint event: disposing it here broke the painting of the
+            ' transparent controls that follow (MsgBoxJL's message and icon).
             Guia.Dispose()
-            Empleo.Dispose()
 
         Catch ex As Exception
         End Try

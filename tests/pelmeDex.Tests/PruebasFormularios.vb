@@ -243,12 +243,14 @@ Public Class PruebasFormularios
         Assert.Equal(Color.Teal, Principal.BackColor)
         Assert.Equal(Color.Teal, Principal.Controls.OfType(Of MdiClient).Single.BackColor)
 
-        Using Mapa As New Bitmap(20, 10)
-            Efecto.Degradado(New Panel With {.Width = 20, .Height = 10}, New PaintEventArgs(Graphics.FromImage(Mapa), New Rectangle(0, 0, 20, 10)),
+        Using Mapa As New Bitmap(20, 10), Lienzo As Graphics = Graphics.FromImage(Mapa)
+            Efecto.Degradado(New Panel With {.Width = 20, .Height = 10}, New PaintEventArgs(Lienzo, New Rectangle(0, 0, 20, 10)),
                              Color.Red, Color.Blue, Drawing2D.LinearGradientMode.Horizontal)
+            Lienzo.FillRectangle(Brushes.Lime, 19, 9, 1, 1)
             Assert.True(Mapa.GetPixel(2, 5).R > 200 And Mapa.GetPixel(2, 5).B < 60)
             Assert.True(Mapa.GetPixel(17, 5).B > 200 And Mapa.GetPixel(17, 5).R < 60)
             Assert.Equal(Color.Navy.ToArgb, Mapa.GetPixel(0, 5).ToArgb)
+            Assert.Equal(Color.Lime.ToArgb, Mapa.GetPixel(19, 9).ToArgb)
         End Using
     End Sub
 End Class
