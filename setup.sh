@@ -59,7 +59,7 @@ fi
 pgrep -x openbox >/dev/null || { setsid nohup openbox >/dev/null 2>&1 & sleep 1; }
 
 case "$1" in
-  test) dotnet test tests/pelmeDex.Tests --blame-hang-timeout 10m ;;
+  test) dotnet test tests/pelmeDex.Tests --blame-hang-timeout 5m ;;
   ejemplo) dotnet build -v q -nologo ejemplo -o /tmp/pelmedex-ejemplo >/dev/null
            mono /tmp/pelmedex-ejemplo/Ejemplo.exe "${2:-$HOME/pelmedex-ejemplo.ini}" ;;
 esac

@@ -94,19 +94,35 @@ Public Class Ventanas
         Responder("MessageBoxForm", Sub(f) f.Close())
     End Sub
 
+    Private Shared Fallo As Exception
+
+    ''' <summary>Fails when a step failed or was never reached.</summary>
     Public Shared Sub Verificar()
-        Dim Faltan As Integer = Pasos.Count
+        Dim Faltan As Integer = Pasos.Count, Error_ As Exception = Fallo
         Pasos.Clear()
+        Fallo = Nothing
+        If Error_ IsNot Nothing Then Throw New Exception("Step failed", Error_)
         Assert.Equal(0, Faltan)
+    End Sub
+
+    ''' <summary>A step that fails disposes its window, so that the code under test goes on.</summary>
+    Private Shared Sub Paso(ByVal Forma As Form, ByVal Accion As Action(Of Form))
+        Try
+            Accion(Forma)
+        Catch ex As Exception
+            Fallo = ex
+            Pasos.Clear()
+            Forma.Dispose()
+        End Try
     End Sub
 
     Private Shared Sub Reloj_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Reloj.Tick
         If Pasos.Count = 0 Then Reloj.Stop() : Return
         For Each Forma As Form In Application.OpenForms
-            If Forma.Visible AndAlso Forma.GetType.Name = Pasos.Peek.Key Then
+            If Forma.Visible AndAlso Forma.Modal AndAlso Forma.GetType.Name = Pasos.Peek.Key Then
                 If Forma.GetType.Name = "MessageBoxForm" Then Titulos.Add(Forma.Text)
                 ' Run after this tick returns: a modal window opened from inside a tick would get no ticks.
-                Forma.BeginInvoke(Pasos.Dequeue().Value, Forma)
+                Forma.BeginInvoke(New Action(Of Form, Action(Of Form))(AddressOf Paso), Forma, Pasos.Dequeue().Value)
                 Return
             End If
         Next

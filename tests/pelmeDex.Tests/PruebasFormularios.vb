@@ -94,6 +94,7 @@ Public Class PruebasFormularios
         Assert.Equal(Color.Beige, Hija.BackColor)
         Tablero.QuitarFormulario(Hija, Contenedor)
         Assert.Empty(Contenedor.Controls)
+        Hija.Dispose()
 
         Tablero.BorrarBotones()
         Assert.Empty(Menu.Controls.OfType(Of Button))
