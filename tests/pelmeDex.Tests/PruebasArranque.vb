@@ -26,18 +26,6 @@ Public Class PruebasArranque
         Assert.Equal("Desde el 5 de marzo del 2026", Cad.FechaCompleta("2026-03-05"))
     End Sub
 
-    Public Class UsuarioDelPrograma
-        Public Property Usuario As String
-        Public Property Nombre As String
-        Public Property Password As String
-        Public Property Modulos As String
-        Public Property IdUsuario As Integer
-        Public Property ColorFondo As Integer
-        Public Property FondoControles As Integer
-        Public Property FormatoNormal As Boolean
-        Public Property MasDatos As String
-    End Class
-
     Private Function BaseConUsuario() As BasesDD
         Dim deBdD As BasesDD = BaseNueva("pelmedex_login")
         Dim AU As New AuxiliarUsuarios, cnn As New Odbc.OdbcConnection
@@ -62,7 +50,7 @@ Public Class PruebasArranque
     <Fact>
     Public Sub PedirUsuario_EntraSoloConLaContraseñaCorrecta()
         Dim deBdD As BasesDD = BaseConUsuario()
-        Dim Conex As New Conexion, AU As New AuxiliarUsuarios, Usuario As New UsuarioDelPrograma
+        Dim Conex As New Conexion, AU As New AuxiliarUsuarios, Usuario As New Ejemplo.Programa.UsuarioActual
 
         Ventanas.Responder("frmLoginFlat", Sub(f) Escribir(f, "ANA", "secreta"))
         Assert.True(Conex.PedirUsuario(deBdD, AU, Usuario))

@@ -3,7 +3,7 @@ Public Class PruebasBasesDD
     <Fact>
     Public Sub SiCreaUsuarioDefault_CreaSUPERVISORUnaSolaVez()
         Dim deBdD As BasesDD = BaseNueva("pelmedex_default")
-        Dim AU As New AuxiliarUsuarios, Usuario As New PruebasArranque.UsuarioDelPrograma
+        Dim AU As New AuxiliarUsuarios, Usuario As New Ejemplo.Programa.UsuarioActual
         AU.SiCreaUsuarioDefault(deBdD, 30)
         AU.SiCreaUsuarioDefault(deBdD, 30)
         Assert.Equal(1L, CLng(Escalar(deBdD, "SELECT COUNT(*) FROM usuarios")))
