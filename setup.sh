@@ -9,7 +9,7 @@ cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive DISPLAY=:99 MONO_IOMAP=all
 paquetes="mono-runtime mono-devel libmono-system-windows-forms4.0-cil libmono-system-data4.0-cil
  libmono-system-management4.0-cil libgdiplus xvfb openbox mariadb-server mariadb-client
- unixodbc unixodbc-dev odbc-mariadb libwinpr2-2 gcc"
+ unixodbc unixodbc-dev odbc-mariadb gcc"
 if ! dpkg -s $paquetes >/dev/null 2>&1; then
   apt-get update -qq
   apt-get install -y -qq $paquetes >/dev/null

@@ -395,7 +395,7 @@ Public Class AuxiliarUsuarios
             If .AbrirBdD(dbLocal, deBdD) Then
                 If .LastRec(dbLocal, "usuarios") = 0 Then
                     'crear usuario supervisor
-                    Dim Cual As New AuxiliarUsuarios
+                    Dim Cual As AuxiliarUsuarios = Me
                     'debe existir este usuario por default, que solo sirve para admin
                     .AgregaCampo("Usuario", Cual.EscribeUsuario("SUPERVISOR"), Nothing)
                     .AgregaCampo("Nombre", Cual.EscribeNombre("ADMINISTRADOR DEL SISTEMA"), Nothing)

@@ -333,7 +333,7 @@ Public Class BasesDD
 			filestream.Close()
 
 			cmdos = cnn.CreateCommand
-			cmdos.CommandText = "UPDATE " & Tabla & " SET " & Campo & "=?" & Condicion
+			cmdos.CommandText = "UPDATE " & Tabla & " SET " & Campo & "=? " & Condicion
 			cmdos.Parameters.Add(New Odbc.OdbcParameter("@imagen", MyData))
 			cmdos.ExecuteNonQuery()
 			stream.Close()
@@ -364,7 +364,7 @@ Public Class BasesDD
 			Dim fs As FileStream
 			Dim archUpd() As Byte
 
-			AbrirTabla(Da, Ds, cnn, stTabla & Condicion)
+			AbrirTabla(Da, Ds, cnn, stTabla & " " & Condicion)
 			cmdbldr = New Odbc.OdbcCommandBuilder(Da)
 			fs = New FileStream(stArchivo, FileMode.OpenOrCreate, FileAccess.Read)
 			ReDim archUpd(fs.Length - 1)
@@ -416,7 +416,7 @@ Public Class BasesDD
 		If Trim(stCondicion) <> vbNullString Then
 			If InStr(stCondicion, "WHERE", CompareMethod.Text) = Nothing Then stCondicion = " WHERE " & stCondicion
 		End If
-		stSQL = stSQL & stCondicion
+		stSQL = stSQL & " " & stCondicion
 		mvSentenciaSQL = stSQL
 		cmdos.CommandText = stSQL
 		cmdos.ExecuteNonQuery()
@@ -440,7 +440,7 @@ Public Class BasesDD
 	Public Sub AgregaCampo(ByVal Campo As String, ByVal Valor As String, Optional ByVal stDelimitador As String = "'")
 		Dim cbCampo As Campos
 		cbCampo.Campo = Campo
-		Valor = Replace(Valor, "'", Chr(34))
+		Valor = Replace(Replace(Valor, "\", "\\"), "'", Chr(34))
 		cbCampo.Valor = stDelimitador & Valor & stDelimitador
 		clnCampos.Add(cbCampo)
 	End Sub
@@ -565,17 +565,17 @@ Public Class BasesDD
 		If cmRegPrs.Read Then
 			stSTR = "UPDATE " & stTabla & " SET Contenido=?"
 			Tipo = UCase(cmRegPrs.Item("Tipo").ToString)
-			If Tipo = "C" Or Tipo = "B" Then
+			If Tipo = "C" Or Tipo = "R" Then
 				stContenido = vValor & ""
 			ElseIf Tipo = "N" Then
 				stContenido = vValor & ""
 			ElseIf Tipo = "F" Or Tipo = "D" Then
 				If IsDate(vValor) Then
-					stContenido = Format(vValor, "yyyy-MM-dd")
+					stContenido = Format(CDate(vValor), "yyyy-MM-dd")
 				Else
 					stContenido = "0000-00-00"
 				End If
-			ElseIf Tipo = "L" Then
+			ElseIf Tipo = "L" Or Tipo = "B" Then
 				stContenido = IIf(vValor, "1", "0")
 			End If
 			stSTR = stSTR + " WHERE DATO=?"
@@ -633,17 +633,17 @@ Public Class BasesDD
 		cmRegPrs = cmdos.ExecuteReader
 		If Not cmRegPrs.Read Then
 			stSTR = "INSERT INTO " & stTabla & " (Dato, Contenido, Tipo, Comentario) VALUES(?,?,?,?)"
-			If stTipo.ToUpper = "C" Or stTipo = "B" Or stTipo = "R" Then
+			If stTipo.ToUpper = "C" Or stTipo = "R" Then
 				stContenido = vValor & ""
 			ElseIf stTipo.ToUpper = "N" Then
 				stContenido = vValor & ""
 			ElseIf stTipo.ToUpper = "F" Or stTipo = "D" Then
 				If IsDate(vValor) Then
-					stContenido = Format(vValor, "yyyy-MM-dd")
+					stContenido = Format(CDate(vValor), "yyyy-MM-dd")
 				Else
 					stContenido = "0000-00-00"
 				End If
-			ElseIf stTipo.ToUpper = "L" Then
+			ElseIf stTipo.ToUpper = "L" Or stTipo = "B" Then
 				stContenido = IIf(vValor, "1", "0")
 			End If
 			cmRegPrs.Close()

@@ -138,7 +138,7 @@ Public Class Cadenas
             Case Is < 2000000
                 s = "UN MILLON " & NumeroAletras(value Mod 1000000) : Return s
             Case Is < 1000000000000.0#
-                s = NumeroAletras(Int(value / 1000000)) & " MILLONES "
+                s = NumeroAletras(Int(value / 1000000)) & " MILLONES"
                 If (value - Int(value / 1000000) * 1000000) Then s = s & Space(1) & NumeroAletras(value - Int(value / 1000000) * 1000000)
                 Return s
             Case Is = 1000000000000.0#

@@ -1,7 +1,10 @@
-/* Stand-in for the few user32 and gdi32 calls that pelmeDex declares (mapped by pelmeDex.dll.config).
- * ReleaseCapture and SendMessage do nothing: moving and sizing a window belongs to the window
- * manager. CreateRoundRectRgn builds the rounded region with libgdiplus and returns libgdiplus' own
- * region, which is what Region.FromHrgn takes under Mono. */
+/* Stand-in for the few user32 and gdi32 calls, and kernel32's GetSystemTime, that pelmeDex declares
+ * (mapped by pelmeDex.dll.config). GetSystemTime reads the UTC clock. ReleaseCapture and SendMessage
+ * do nothing: moving and sizing a window belongs to the window manager. CreateRoundRectRgn builds
+ * the rounded region with libgdiplus and returns libgdiplus' own region, which is what
+ * Region.FromHrgn takes under Mono. */
+#include <time.h>
+
 typedef void *GpPath, *GpRegion;
 int GdipCreatePath(int fillMode, GpPath *path);
 int GdipAddPathArc(GpPath path, float x, float y, float width, float height, float startAngle, float sweepAngle);
@@ -9,6 +12,27 @@ int GdipAddPathRectangle(GpPath path, float x, float y, float width, float heigh
 int GdipClosePathFigure(GpPath path);
 int GdipCreateRegionPath(GpPath path, GpRegion *region);
 int GdipDeletePath(GpPath path);
+
+typedef struct {
+	short wYear, wMonth, wDayOfWeek, wDay, wHour, wMinute, wSecond, wMilliseconds;
+} SYSTEMTIME;
+
+void GetSystemTime(SYSTEMTIME *lpSystemTime)
+{
+	struct timespec ts;
+	struct tm tm;
+
+	clock_gettime(CLOCK_REALTIME, &ts);
+	gmtime_r(&ts.tv_sec, &tm);
+	lpSystemTime->wYear = tm.tm_year + 1900;
+	lpSystemTime->wMonth = tm.tm_mon + 1;
+	lpSystemTime->wDayOfWeek = tm.tm_wday;
+	lpSystemTime->wDay = tm.tm_mday;
+	lpSystemTime->wHour = tm.tm_hour;
+	lpSystemTime->wMinute = tm.tm_min;
+	lpSystemTime->wSecond = tm.tm_sec;
+	lpSystemTime->wMilliseconds = ts.tv_nsec / 1000000;
+}
 
 void ReleaseCapture(void) {}
 

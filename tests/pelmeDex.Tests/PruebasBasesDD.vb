@@ -4,6 +4,7 @@ Public Class PruebasBasesDD
     Public Sub SiCreaUsuarioDefault_CreaSUPERVISORUnaSolaVez()
         Dim deBdD As BasesDD = BaseNueva("pelmedex_default")
         Dim AU As New AuxiliarUsuarios, Usuario As New Ejemplo.Programa.UsuarioActual
+        Call New Criptografia().AsignarCodecs(AU, "11", "22", "33", "44")
         AU.SiCreaUsuarioDefault(deBdD, 30)
         AU.SiCreaUsuarioDefault(deBdD, 30)
         Assert.Equal(1L, CLng(Escalar(deBdD, "SELECT COUNT(*) FROM usuarios")))
@@ -36,6 +37,10 @@ Public Class PruebasBasesDD
         Assert.Equal(Id, Conex.RegistraIngreso(deBdD, cnn, "ANA", "yyyy/MM/dd"))
         Assert.NotEqual(Id, Conex.RegistraIngreso(deBdD, cnn, "LUIS", "yyyy/MM/dd"))
         Assert.Equal(2L, CLng(Escalar(deBdD, "SELECT COUNT(*) FROM usuariosconectados")))
+        Id = Conex.RegistraIngreso(deBdD, cnn, "PC\ANA", "yyyy/MM/dd")
+        Assert.Equal(Id, Conex.RegistraIngreso(deBdD, cnn, "PC\ANA", "yyyy/MM/dd"))
+        Assert.Equal("PC\ANA", Fila(deBdD, "SELECT Usuario FROM usuariosconectados WHERE Id = " & Id)(0))
+        Assert.Equal(3L, CLng(Escalar(deBdD, "SELECT COUNT(*) FROM usuariosconectados")))
     End Sub
 
     <Fact>
@@ -77,6 +82,9 @@ Public Class PruebasBasesDD
         deBdD.IniciaDato("Fondo", "10,20,30", "R", "", cnn)
         deBdD.IniciaDato("Letras", "Red", "R", "", cnn)
         deBdD.IniciaDato("empresa", "Otra", "C", "", cnn)
+        deBdD.IniciaDato("Abierto", True, "B", "", cnn)
+        deBdD.IniciaDato("Cerrado", False, "B", "", cnn)
+        deBdD.IniciaDato("Inicio", "2026-01-31", "D", "", cnn)
         Assert.Equal("Abarrotes", deBdD.LeeDato("Empresa", cnn))
         Assert.Equal("Nombre", deBdD.LeeDato("Empresa", cnn, , True))
         Assert.Equal(16.0, deBdD.LeeDato("Iva", cnn))
@@ -84,17 +92,23 @@ Public Class PruebasBasesDD
         Assert.Equal(True, deBdD.LeeDato("Activo", cnn))
         Assert.Equal(Color.FromArgb(10, 20, 30), deBdD.LeeDato("Fondo", cnn))
         Assert.Equal(Color.Red, deBdD.LeeDato("Letras", cnn))
+        Assert.Equal({True, #1/31/2026#}, {deBdD.LeeDato("Abierto", cnn), deBdD.LeeDato("Inicio", cnn)})
         Assert.Equal(False, deBdD.LeeDato("Falta", cnn))
 
         deBdD.GrabaDato("Iva", "8.5", cnn)
         deBdD.GrabaDato("Cierre", "no es fecha", cnn)
         deBdD.GrabaDato("Activo", False, cnn)
         deBdD.GrabaDato("Empresa", "O'Brien", cnn)
+        deBdD.GrabaDato("Fondo", "0,0,255", cnn)
+        deBdD.GrabaDato("Cerrado", True, cnn)
+        deBdD.GrabaDato("Inicio", "2026-02-28", cnn)
         Assert.Null(deBdD.GrabaDato("Falta", "x", cnn))
         Assert.Equal(8.5, deBdD.LeeDato("Iva", cnn))
         Assert.Null(deBdD.LeeDato("Cierre", cnn))
         Assert.Equal(False, deBdD.LeeDato("Activo", cnn))
         Assert.Equal("O'Brien", deBdD.LeeDato("Empresa", cnn))
+        Assert.Equal({Color.FromArgb(0, 0, 255), True, #2/28/2026#},
+                     {deBdD.LeeDato("Fondo", cnn), deBdD.LeeDato("Cerrado", cnn), deBdD.LeeDato("Inicio", cnn)})
         deBdD.CerrarBdD(cnn)
     End Sub
 
@@ -104,19 +118,24 @@ Public Class PruebasBasesDD
         Assert.True(deBdD.EjecutarSQL(deBdD, "CREATE TABLE articulos (Id INT AUTO_INCREMENT PRIMARY KEY, Nombre VARCHAR(50), Precio DOUBLE)"))
         Assert.False(deBdD.EjecutarSQL(deBdD, "CREATE TABLA mal"))
         Assert.True(deBdD.AbrirBdD(cnn, deBdD))
-        For Each Articulo As String() In {({"Sal", "5"}), ({"Azúcar", "20.5"}), ({"Café", "12"})}
+        For Each Articulo As String() In {({"Sal", "5"}), ({"Azúcar", "20.5"}), ({"Café", "12"}), ({"C:\tmp\nota.txt", "1"}), ({"fin\", "2"})}
             deBdD.AgregaCampo("Nombre", Articulo(0))
             deBdD.AgregaCampo("Precio", Articulo(1), Nothing)
             Assert.True(deBdD.AgregarRegistro(cnn, "articulos"))
         Next
-        Assert.Equal(3L, deBdD.LastId(cnn, "articulos"))
+        Assert.Equal(5L, deBdD.LastId(cnn, "articulos"))
+        Assert.Equal({"C:\tmp\nota.txt", "fin\"}, {Fila(deBdD, "SELECT Nombre FROM articulos WHERE Id = 4")(0), Fila(deBdD, "SELECT Nombre FROM articulos WHERE Id = 5")(0)})
+        deBdD.EjecutarSQL(deBdD, "DELETE FROM articulos WHERE Id > 3")
         deBdD.AgregaCampo("Id", "1", Nothing)
         Assert.False(deBdD.AgregarRegistro(cnn, "articulos", False))
 
         deBdD.AgregaCampo("Nombre", "Sal de mar's")
         deBdD.AgregaCampo("Precio", "7.5", Nothing)
         deBdD.ActualizarRegistro(cnn, "articulos", "Id = 1")
-        Assert.Equal("UPDATE articulos SET Nombre='Sal de mar""s',Precio=7.5 WHERE Id = 1", deBdD.SentenciaSQL)
+        Assert.Equal("UPDATE articulos SET Nombre='Sal de mar""s',Precio=7.5  WHERE Id = 1", deBdD.SentenciaSQL)
+        deBdD.AgregaCampo("Precio", "20.5", Nothing)
+        deBdD.ActualizarRegistro(cnn, "articulos", "WHERE Id = 2")
+        Assert.Equal(20.5, Fila(deBdD, "SELECT Precio FROM articulos WHERE Id = 2")(0))
 
         Dim Lector As Odbc.OdbcDataReader = Nothing
         Assert.True(deBdD.AbrirConsulta(Lector, cnn, "Articulos WHERE Precio > 7 ORDER BY Precio", "Nombre"))
@@ -151,7 +170,7 @@ Public Class PruebasBasesDD
     Public Sub Archivos_SeGuardanExtraenYMuestran()
         Dim deBdD As BasesDD = BaseNueva("pelmedex_blob"), cnn As New Odbc.OdbcConnection
         deBdD.EjecutarSQL(deBdD, "CREATE TABLE archivos (Id INT PRIMARY KEY, Contenido LONGBLOB)")
-        deBdD.EjecutarSQL(deBdD, "INSERT INTO archivos (Id) VALUES (1), (2)")
+        deBdD.EjecutarSQL(deBdD, "INSERT INTO archivos (Id) VALUES (1), (2), (3), (4)")
         Dim Imagen As String = ArchivoTemporal(".png")
         Using Mapa As New Bitmap(4, 3)
             Mapa.SetPixel(1, 1, Color.Red)
@@ -161,7 +180,9 @@ Public Class PruebasBasesDD
         deBdD.AbrirBdD(cnn, deBdD)
         deBdD.ActualizarBLOB(cnn, "archivos", "Contenido", "Id = 1", Imagen)
         Assert.True(deBdD.ActualizarDocumento(cnn, "archivos", "Contenido", "Id = 2", Imagen))
-        For Each Id As Integer In {1, 2}
+        deBdD.ActualizarBLOB(cnn, "archivos", "Contenido", "WHERE Id = 3", Imagen)
+        Assert.True(deBdD.ActualizarDocumento(cnn, "archivos", "Contenido", "WHERE Id = 4", Imagen))
+        For Each Id As Integer In {1, 2, 3, 4}
             Dim Guardado() As Byte = Fila(deBdD, "SELECT Contenido FROM archivos WHERE Id = " & Id)(0)
             Assert.Equal(Bytes, Guardado)
             Dim Copia As String = ArchivoTemporal(".png")

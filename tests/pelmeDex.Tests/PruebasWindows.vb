@@ -105,13 +105,12 @@ Public Class PruebasWindows
 
     <Fact>
     Public Sub MiliSegundos_DaLaParteDeMilisegundos()
-        Dim Leidos As New List(Of Integer)
         For i As Integer = 1 To 5
-            Leidos.Add(New Equipo().MiliSegundos())
+            Dim Leido As Integer = New Equipo().MiliSegundos()
+            ' How far the clock has gone since the call, across the wrap at 1000
+            Assert.InRange((Date.UtcNow.Millisecond - Leido + 1000) Mod 1000, 0, 15)
             Threading.Thread.Sleep(7)
         Next
-        Assert.All(Leidos, Sub(m) Assert.InRange(m, 0, 999))
-        Assert.True(Leidos.Distinct.Count > 1)
     End Sub
 
     <Fact>
