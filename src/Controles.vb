@@ -112,7 +112,7 @@ Public Class Controles
             mkeFecha.Mask = Nothing
             mkeFecha.Text = Format(ddFecha, stFormato)
         Else
-            mkeFecha.Text = Nothing
+            mkeFecha.Text = ""
             PonerMascara(mkeFecha, stMascara)
         End If
     End Sub

@@ -482,13 +482,13 @@ Public Class MsgBoxJL
                 AddHandler Comando.Click, AddressOf EventoClick
                 WinMsg.Controls.Add(Comando)
 
-                Izquierda = CShort(Izquierda - (Comando.Width + 12))
+                If X > 0 Then Izquierda = CShort(Izquierda - (CType(alstBotones.Item(X - 1), Button).Width + 12))
 
             Next X
 
             ' BotonConFoco must be between 1 and the button count, or the list lookup throws.
             Comando = alstBotones.Item(mvBotonConFoco - 1)
-            Comando.Focus()
+            .ActiveControl = Comando
 
             '--- Icono ---
             Select Case WinIcon

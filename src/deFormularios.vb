@@ -273,19 +273,19 @@ Public Class deFormularios
         End With
         If Not IsNothing(btnCerrar) Then
             With btnCerrar
-                .Left = frmMDI.Width - .Width - 5
                 .Top = 1
                 .Width = 29
                 .Height = 23
+                .Left = frmMDI.Width - .Width - 5
                 .Visible = True
             End With
         End If
         If Not IsNothing(btnMinimizar) Then
             With btnMinimizar
-                .Left = (btnCerrar.Left) - .Width - 5
                 .Top = btnCerrar.Top
                 .Width = btnCerrar.Width
                 .Height = btnCerrar.Height
+                .Left = (btnCerrar.Left) - .Width - 5
                 .Visible = True
             End With
         End If

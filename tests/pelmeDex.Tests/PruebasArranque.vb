@@ -77,7 +77,10 @@ Public Class PruebasArranque
     Public Sub EditarTexto_GrabaElArchivoSoloAlAceptar()
         Dim Archivo As String = ArchivoTemporal(".txt")
         IO.File.WriteAllText(Archivo, "uno")
-        Dim Editor As New EdicionTexto With {.ArchivoAEditar = Archivo}
+        Dim Ini As String = ArchivoTemporal(".ini")
+        Call New DeINIs().EscribeIni("frmEditor", "Izquierda", "40", Ini)
+        Call New DeINIs().EscribeIni("frmEditor", "Arriba", "60", Ini)
+        Dim Editor As New EdicionTexto With {.ArchivoAEditar = Archivo, .ArchivoConfiguracion = Ini}
 
         Ventanas.Responder("frmEditor", Sub(f)
                                             Assert.Equal("uno", Control(Of TextBox)(f, "artEditor").Text)
@@ -95,5 +98,6 @@ Public Class PruebasArranque
         Ventanas.Verificar()
         Assert.Equal("dos", IO.File.ReadAllText(Archivo))
         Assert.Equal("dos", Editor.Contenido)
+        Assert.Equal({"40", "60"}, {New DeINIs().LeeIni("frmEditor", "Izquierda", Ini), New DeINIs().LeeIni("frmEditor", "Arriba", Ini)})
     End Sub
 End Class

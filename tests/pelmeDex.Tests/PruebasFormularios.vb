@@ -6,9 +6,11 @@ Public Class PruebasFormularios
 
     <Fact>
     Public Sub MsgBoxJL_DevuelveElBotonPulsado()
-        Dim Caja As New MsgBoxJL With {.Titulo = "Pregunta", .Mensaje = "¿Grabar?", .BotonDefault = 1, .BotonCancel = 3}
+        Dim Caja As New MsgBoxJL With {.Titulo = "Pregunta", .Mensaje = "¿Grabar?", .BotonDefault = 1, .BotonCancel = 3, .BotonConFoco = 2}
         Caja.AgregarBoton("Sí") : Caja.AgregarBoton("No") : Caja.AgregarBoton("Cancelar")
         Ventanas.Responder("Form", Sub(f)
+                                       Assert.True(Boton(f, "No").Focused)
+                                       Assert.Equal({12, 12}, {Boton(f, "No").Left - Boton(f, "Sí").Right, Boton(f, "Cancelar").Left - Boton(f, "No").Right})
                                        Assert.Equal("Sí", CType(f.AcceptButton, Button).Text)
                                        Assert.Equal("Cancelar", CType(f.CancelButton, Button).Text)
                                        f.Close()
@@ -150,11 +152,11 @@ Public Class PruebasFormularios
             Assert.Equal(Par.Value, OtraForma.Cursor)
         Next
 
-        Dim Principal As New Form, Cerrar As New Button With {.Width = 20}, Minimizar As New Button With {.Width = 20}
+        Dim Principal As New Form, Cerrar As New Button With {.Width = 75}, Minimizar As New Button With {.Width = 75}
         Borde.BordeFormularioMDI(Principal, Cerrar, Minimizar)
         Assert.Equal(SystemInformation.WorkingArea.Size, Principal.Size)
-        Assert.Equal({Principal.Width - 25, 1, 29}, {Cerrar.Left, Cerrar.Top, Cerrar.Width})
-        Assert.Equal({Cerrar.Left - 25, 29}, {Minimizar.Left, Minimizar.Width})
+        Assert.Equal({Principal.Width - 34, 1, 29}, {Cerrar.Left, Cerrar.Top, Cerrar.Width})
+        Assert.Equal({Cerrar.Left - 34, 29}, {Minimizar.Left, Minimizar.Width})
     End Sub
 
     <Fact>
@@ -231,7 +233,7 @@ Public Class PruebasFormularios
         Assert.Equal({"", "05/03/2026"}, {Fecha.Mask, Fecha.Text})
         Ctl.ResaltaMaskEdit(Fecha)
         Assert.Equal({"00/00/0000", "05/03/2026"}, {Fecha.Mask, Fecha.Text})
-        Dim Mala As New MaskedTextBox With {.Text = "no es fecha"}
+        Dim Mala As New MaskedTextBox With {.Mask = "00/00/0000", .Text = "99999999"}
         Ctl.ValidaMaskEdit(Mala)
         Assert.Equal({"00/00/0000", "  /  /"}, {Mala.Mask, Mala.Text})
     End Sub
