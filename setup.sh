@@ -9,22 +9,27 @@ cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive DISPLAY=:99 MONO_IOMAP=all
 paquetes="mono-runtime mono-devel libmono-system-windows-forms4.0-cil libmono-system-data4.0-cil
  libmono-system-management4.0-cil libgdiplus xvfb openbox mariadb-server mariadb-client
- unixodbc unixodbc-dev odbc-mariadb gcc"
+ unixodbc unixodbc-dev odbc-mariadb odbc-mdbtools gcc"
 if ! dpkg -s $paquetes >/dev/null 2>&1; then
   apt-get update -qq
   apt-get install -y -qq $paquetes >/dev/null
 fi
 
-# Native stand-ins for user32/gdi32 and for the ODBC driver's setup library
+# Native stand-ins for user32/gdi32, for the ODBC driver's setup library and for the Access driver
 gcc -shared -fPIC -o /usr/local/lib/libpelmewin32.so stubs/win32.c -L/usr/lib -lgdiplus
 gcc -shared -fPIC -o /usr/local/lib/libpelmeconfigdsn.so stubs/configdsn.c -lodbcinst
+mdbtools=/usr/lib/$(gcc -print-multiarch)/odbc
+gcc -shared -fPIC -o /usr/local/lib/libpelmeaccess.so stubs/access.c -ldl \
+  -Wl,--no-as-needed -L$mdbtools -l:libmdbodbc.so -Wl,-rpath,$mdbtools
 ldconfig
 
-# The driver name that Conexion.CrearODBCparaPZ uses, and the DSN that BasesDD names
+# The driver names that Conexion.CrearODBCparaPZ and BasesDD.AbrirAccess use, and the DSN that BasesDD names
 odbcinst -i -d -r >/dev/null <<'EOF'
 [MySQL ODBC 3.51 Driver]
 Driver=libmaodbc.so
 Setup=libpelmeconfigdsn.so
+[Microsoft Access Driver (*.mdb, *.accdb)]
+Driver=libpelmeaccess.so
 EOF
 odbcinst -i -s -l -r >/dev/null <<'EOF'
 [myodbc3-test]

@@ -214,4 +214,40 @@ Public Class PruebasBasesDD
         Assert.Equal({"copia.rpt", "ventas.rpt"}, IO.Directory.GetFiles(Carpeta).Select(AddressOf IO.Path.GetFileName).OrderBy(Function(n) n))
         deBdD.CerrarBdD(cnn)
     End Sub
+
+    ''' <summary>Debian's JET4 sample from mrtg-contrib, read through the Access driver that setup.sh registers.</summary>
+    <Fact>
+    Public Sub AbrirAccess_LeeUnArchivoMdb()
+        Dim Carpeta As String = ArchivoTemporal("")
+        IO.Directory.CreateDirectory(Carpeta)
+        Dim Bajar As New ProcessStartInfo("bash", "-c ""apt-get download -qq mrtg-contrib && dpkg-deb -x mrtg-contrib_*.deb . 2>/dev/null""") With {.WorkingDirectory = Carpeta, .UseShellExecute = False}
+        Process.Start(Bajar).WaitForExit()
+        Dim Monitor As String = Carpeta & "/usr/share/doc/mrtg-contrib/examples/contrib/monitor"
+        Dim deBdD As New BasesDD With {.cMiBase = "Monitor.mdb"}, cnn As Odbc.OdbcConnection = Nothing
+        Dim Lector As Object = Nothing, Registro As DataRow = Nothing
+
+        ' Read by position: mdbtools gives empty column names
+        For Each Ruta As String In {Monitor, Monitor & "/"}
+            deBdD.cRuta = Ruta
+            Assert.True(deBdD.AbrirAccess(cnn))
+            Assert.Equal(ConnectionState.Open, cnn.State)
+            Assert.True(deBdD.AbrirConsulta(Lector, cnn, "SELECT ID, LineSpeed, EMail_Address FROM Monitor_Authenticate"))
+            Assert.True(Lector.Read())
+            Assert.Equal({"1", "33600", "nobody@sunnyline.co.za"}, {CStr(Lector(0)), CStr(Lector(1)), CStr(Lector(2))})
+            Lector.Close()
+            Assert.True(Lector.IsClosed)
+            Assert.True(deBdD.AbrirDataRow(cnn, Registro, "Monitor_Authenticate"))
+            Dim Valores As String() = Array.ConvertAll(Registro.ItemArray, Function(Valor) Valor.ToString)
+            Assert.Equal(12, Valores.Length)
+            Assert.Equal("1", Valores(0))
+            Assert.Subset(New HashSet(Of String)(Valores), New HashSet(Of String) From {"33600", "nobody@sunnyline.co.za"})
+            cnn.Close()
+        Next
+
+        deBdD.cRuta = Monitor : deBdD.cMiBase = "NoHay.mdb"
+        Ventanas.CerrarMensaje()
+        Assert.False(deBdD.AbrirAccess(cnn))
+        Ventanas.Verificar()
+        Assert.Equal({"Error"}, Ventanas.Titulos)
+    End Sub
 End Class
