@@ -65,6 +65,13 @@ Public Module Ayudantes
         Control(Of TextBox)(Dialogo, "txtBaseDD").Text = Base
     End Sub
 
+    ''' <summary>Logs in on frmLoginFlat with the given user and password.</summary>
+    Public Sub Escribir(ByVal Login As Form, ByVal Nombre As String, ByVal Contraseña As String)
+        Control(Of TextBox)(Login, "UsernameTextBox").Text = Nombre
+        Control(Of TextBox)(Login, "PasswordTextBox").Text = Contraseña
+        Pulsar(Login, "btnAceptar")
+    End Sub
+
     Public Sub Pulsar(ByVal Contenedor As Control, ByVal Boton As String)
         Control(Of Button)(Contenedor, Boton).PerformClick()
     End Sub

@@ -41,12 +41,6 @@ Public Class PruebasArranque
         Return deBdD
     End Function
 
-    Private Sub Escribir(ByVal Login As Form, ByVal Nombre As String, ByVal Contraseña As String)
-        Control(Of TextBox)(Login, "UsernameTextBox").Text = Nombre
-        Control(Of TextBox)(Login, "PasswordTextBox").Text = Contraseña
-        Pulsar(Login, "btnAceptar")
-    End Sub
-
     <Fact>
     Public Sub PedirUsuario_EntraSoloConLaContraseñaCorrecta()
         Dim deBdD As BasesDD = BaseConUsuario()

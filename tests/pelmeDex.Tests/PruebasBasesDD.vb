@@ -9,11 +9,7 @@ Public Class PruebasBasesDD
         AU.SiCreaUsuarioDefault(deBdD, 30)
         Assert.Equal(1L, CLng(Escalar(deBdD, "SELECT COUNT(*) FROM usuarios")))
 
-        Ventanas.Responder("frmLoginFlat", Sub(f)
-                                               Control(Of TextBox)(f, "UsernameTextBox").Text = "SUPERVISOR"
-                                               Control(Of TextBox)(f, "PasswordTextBox").Text = "SUPERVISOR"
-                                               Pulsar(f, "btnAceptar")
-                                           End Sub)
+        Ventanas.Responder("frmLoginFlat", Sub(f) Escribir(f, "SUPERVISOR", "SUPERVISOR"))
         Assert.True(New Conexion().PedirUsuario(deBdD, AU, Usuario))
         Ventanas.Verificar()
         Assert.Equal("ADMINISTRADOR DEL SISTEMA", Usuario.Nombre)

@@ -8,9 +8,7 @@ Public Class PruebasEjemplo
                                                  End Sub)
         Ventanas.Responder("frmLoginFlat", Sub(f)
                                                Assert.Equal("Ejemplo de pelmeDex", Control(Of Label)(f, "lblPrograma").Text)
-                                               Control(Of TextBox)(f, "UsernameTextBox").Text = "SUPERVISOR"
-                                               Control(Of TextBox)(f, "PasswordTextBox").Text = "SUPERVISOR"
-                                               Pulsar(f, "btnAceptar")
+                                               Escribir(f, "SUPERVISOR", "SUPERVISOR")
                                            End Sub)
         Ventanas.Responder("Form", Sub(f)
                                        Assert.Contains("Bienvenido, ADMINISTRADOR DEL SISTEMA", f.Controls.OfType(Of Label).Select(Function(l) l.Text))
