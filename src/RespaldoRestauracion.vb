@@ -110,17 +110,21 @@ Public Class RespaldoRestauracion
             If Not mvBdD.HayBaseDD(cnAc, BdDActual) Then
                 mvBdD.EjecutarSQL(mvBdD, "CREATE DATABASE IF NOT EXISTS " & CitarIdentificador(BdDActual), False)
 
+                mvBdD.CerrarBdD(cnAc)
                 If mvBdD.AbrirBdD(cnAc, mvBdD, BdDActual, True) Then
                     If mvBdD.AbrirBdD(cnBR, mvBdD, OtraBdD, True) Then
                         mvBdD.EjecutarConsulta(rdTablas, cnBR, "SHOW TABLES")
                         Do While rdTablas.Read()
                             mvBdD.EjecutarConsulta(rdCampos, cnBR, "SHOW CREATE TABLE " & CitarIdentificador(rdTablas(0).ToString))
                             mvBdD.EjecutarSQL(mvBdD, rdCampos(1).ToString, True)
+                            rdCampos.Close()
                         Loop
+                        rdTablas.Close()
                     End If
                 End If
             End If
         End If
+        mvBdD.CerrarBdD(cnAc) : mvBdD.CerrarBdD(cnBR)
 
         ' Copy tables listed in the current database; tables that exist only in OtraBdD are not
         ' copied.
@@ -136,6 +140,7 @@ Public Class RespaldoRestauracion
                         Do While rdCampos.Read()
                             colCampos.Add(rdCampos(0))
                         Loop
+                        rdCampos.Close()
                         mvBdD.EjecutarConsulta(rdCampos, cnBR, "DESCRIBE " & CitarIdentificador(cTabla))
                         Do While rdCampos.Read()
                             Dim i As Short
@@ -145,14 +150,15 @@ Public Class RespaldoRestauracion
                                 ' table spells them. The same list feeds INSERT and SELECT, so
                                 ' positions line up. Columns on only one side are left out.
                                 If LCase(cCampo) = LCase(colCampos(i)) Then
-                                    cCampos += colCampos(i) + ", "
+                                    cCampos += CitarIdentificador(colCampos(i)) + ", "
                                     Exit For
                                 End If
                             Next
                         Loop
+                        rdCampos.Close()
                         ' With no shared column the table is neither truncated nor filled.
                         If cCampos <> Nothing Then
-                            ' Drop the trailing ", ", e.g. "id, nombre, " becomes "id, nombre".
+                            ' Drop the trailing ", ", e.g. "`id`, `nombre`, " becomes "`id`, `nombre`".
                             cCampos = Left(cCampos, Len(cCampos) - 2)
                             cCampos = "INSERT INTO " & CitarIdentificador(BdDActual) & "." & CitarIdentificador(cTabla) & " (" & cCampos & ") SELECT " & cCampos & " FROM " & CitarIdentificador(OtraBdD) & "." & CitarIdentificador(cTabla)
                             ' Truncate first so restored rows replace the existing ones instead of
@@ -162,6 +168,7 @@ Public Class RespaldoRestauracion
                         End If
                     End If
                 Loop
+                rdTablas.Close()
                 ' The other database is dropped only after every table is processed and only when
                 ' both opened.
                 mvBdD.EjecutarSQL(mvBdD, "DROP DATABASE " & CitarIdentificador(OtraBdD), True)
@@ -173,6 +180,7 @@ Public Class RespaldoRestauracion
         End If
         ' Every path reaches here, so the caller's database name is restored whether the copy ran
         ' or returned 1 or 2.
+        mvBdD.CerrarBdD(cnAc) : mvBdD.CerrarBdD(cnBR)
         mvBdD.cMiBase = mvBdDaRestaurar
     End Function
     Public Function Respaldar() As Byte

@@ -53,8 +53,14 @@ Public Class frmRespaldo
             oProceso.WaitForExit()
             lblMonitor.Text &= result & vbCrLf
             lblMonitor.Text &= "Id del proceso " & oProceso.Id.ToString & vbCrLf
-            ' Id and ExitTime have to be read before Close.
+            ' Id, ExitTime and ExitCode have to be read before Close.
             lblMonitor.Text &= "Finalizado a las " & oProceso.ExitTime.ToLongTimeString
+            ' A program that ends with an error code made no backup.
+            If oProceso.ExitCode <> 0 Then
+                mvError = "Error:" & vbCrLf & comando & " terminó con el código " & oProceso.ExitCode
+                lblMonitor.Text &= vbCrLf & mvError
+                byRetorno = 3
+            End If
             oProceso.Close()
         Catch ex As Exception
             lblMonitor.Text = "Error:" & vbCrLf & ex.Message
@@ -119,7 +125,7 @@ Public Class frmRespaldo
                 If mvBdD.cPassword <> Nothing Then elstring &= " --password=" & ArgumentoCitado(mvBdD.cPassword)
                 ' The other program gets the path with this system's separator: MONO_IOMAP maps "\" only in this program's own file calls.
                 elstring &= Space(1) & ArgumentoCitado(mvArespaldar) & " -r " & Chr(34) & Replace(mvRutaResp & mvNombreArch & mvTipoArch, "\", IO.Path.DirectorySeparatorChar) & Chr(34)
-                ' Stays 0 unless Ejecutar catches an exception and sets 3.
+                ' Stays 0 unless Ejecutar cannot run the program, or the program ends with an error code, and sets 3.
                 byRetorno = 0  'Sin error, espera respuesta REAL del proceso ejecutado
                 PonerAviso("Respaldando " & mvArespaldar)
                 Ejecutar(mvExeDump, elstring)

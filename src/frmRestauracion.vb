@@ -67,12 +67,21 @@ Partial Public Class frmRestauracion
             lblMonitor.Text += resultado + Chr(13) + Chr(10)
             lblMonitor.Text += "Id del proceso " + pro.Id.ToString + Chr(13) + Chr(10)
             lblMonitor.Text += "Finalizado a las " + pro.ExitTime.ToLongTimeString
+            ' With --force mysql runs every statement, and ends with an error code if one failed.
+            If pro.ExitCode <> 0 Then
+                mvError = "Error:" + Chr(13) + Chr(10) + comando + " terminó con el código " + pro.ExitCode.ToString
+                lblMonitor.Text += Chr(13) + Chr(10) + mvError
+                byRetorno = 3
+            End If
             pro.Close()
 
         Catch ex As Exception
             lblMonitor.Text = "Error:" + Chr(13) + Chr(10) + ex.Message
             mvError = lblMonitor.Text
             byRetorno = 3
+            ' The program may be running already: closing its input lets it end, and Close releases it.
+            If outputST IsNot Nothing Then outputST.Close()
+            pro.Close()
 
         End Try
         Application.DoEvents()
@@ -89,6 +98,22 @@ Partial Public Class frmRestauracion
             Next
         End If
         Return archivo
+    End Function
+
+    ''' <summary>
+    ''' The backup opens and the restore program starts: only then may the database be dropped.
+    ''' </summary>
+    Private Function SePuedeRestaurar() As Boolean
+        Try
+            System.IO.File.OpenRead(System.IO.Path.Combine(If(mvRutaApp, ""), mvNombreArch)).Close()
+            Using prueba As Process = Process.Start(New ProcessStartInfo(RutaEjecutable(mvExeDump), "--version") With {.UseShellExecute = False, .CreateNoWindow = True, .RedirectStandardOutput = True})
+                prueba.StandardOutput.ReadToEnd()
+                prueba.WaitForExit()
+            End Using
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     Private Shared Function ArgumentoCmd(ByVal valor As String) As String
@@ -117,7 +142,8 @@ Partial Public Class frmRestauracion
         If blEntrando Then
             blEntrando = False
             If mvBdD.AbrirConexion(cnnBdD, mvBdD, True) Then
-                mvBdD.EjecutarSQL(mvBdD, "DROP DATABASE IF EXISTS `" + Replace(mvBdDaRestaurar, "`", "``") + "`", False)
+                ' When the restore cannot run, the database stays as it is and Ejecutar reports the failure.
+                If SePuedeRestaurar() Then mvBdD.EjecutarSQL(mvBdD, "DROP DATABASE IF EXISTS `" + Replace(mvBdDaRestaurar, "`", "``") + "`", False)
                 mvBdD.EjecutarSQL(mvBdD, "CREATE DATABASE IF NOT EXISTS `" + Replace(mvBdDaRestaurar, "`", "``") + "`", False)
                 Dim comando As String = "--force"
 
