@@ -6,6 +6,7 @@ Public Class BasesDD
 	Public Structure Campos
 		Dim Campo As String
 		Dim Valor As String
+		Dim Parametro As String
 	End Structure
 	Private clnCampos As Collection
 	Private mvarcRuta As String 'Para Access es la ruta, para MySQL el servidor
@@ -409,6 +410,7 @@ Public Class BasesDD
 
 		For Each cbCampo In clnCampos
 			stSQL = stSQL & cbCampo.Campo & "=" & cbCampo.Valor
+			If cbCampo.Parametro IsNot Nothing Then cmdos.Parameters.AddWithValue("@" & cbCampo.Campo, cbCampo.Parametro)
 			If i < clnCampos.Count Then stSQL = stSQL & ","
 			i = i + 1
 		Next
@@ -440,8 +442,14 @@ Public Class BasesDD
 	Public Sub AgregaCampo(ByVal Campo As String, ByVal Valor As String, Optional ByVal stDelimitador As String = "'")
 		Dim cbCampo As Campos
 		cbCampo.Campo = Campo
-		Valor = Replace(Replace(Valor, "\", "\\"), "'", Chr(34))
-		cbCampo.Valor = stDelimitador & Valor & stDelimitador
+		' A delimited value goes to the statement as a parameter, exactly as given; without a
+		' delimiter the value is an SQL expression (a number, ENCODE(...)) and goes as it is.
+		If stDelimitador = vbNullString Then
+			cbCampo.Valor = Valor
+		Else
+			cbCampo.Valor = "?"
+			cbCampo.Parametro = Valor & ""
+		End If
 		clnCampos.Add(cbCampo)
 	End Sub
 	''' <summary>
@@ -465,6 +473,7 @@ Public Class BasesDD
 		For Each cbCampo In clnCampos
 			stCampos += cbCampo.Campo
 			stValores += cbCampo.Valor
+			If cbCampo.Parametro IsNot Nothing Then cmdos.Parameters.AddWithValue("@" & cbCampo.Campo, cbCampo.Parametro)
 			If i < clnCampos.Count Then
 				stCampos += ","
 				stValores += ","
@@ -527,6 +536,7 @@ Public Class BasesDD
 			fs.Write(MyData, 0, ArraySize)
 			fs.Close()
 		Catch eerre As Exception
+			MsgBox(eerre.Message, MsgBoxStyle.Critical, "Error")
 		End Try
 
 	End Sub
@@ -598,6 +608,7 @@ Public Class BasesDD
 		HayBaseDD = False
 		mvSentenciaSQL = "SHOW DATABASES LIKE '" + stBaseDD + "'"
 		If EjecutarConsulta(drRegis, BD, mvSentenciaSQL) Then HayBaseDD = True
+		drRegis.Close()
 	End Function
 	Public Function HayTabla(ByRef BD As Odbc.OdbcConnection, ByVal stTabla As String) As Boolean
 		Dim cmdos As Odbc.OdbcCommand = New Odbc.OdbcCommand
@@ -612,6 +623,7 @@ Public Class BasesDD
 				Exit While
 			End If
 		End While
+		drRegis.Close()
 	End Function
 	''' <summary>
 	''' Rutina para inicializar valores en la tabla configuracion

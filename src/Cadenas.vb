@@ -49,6 +49,8 @@ Public Class Cadenas
 
     Public Function NumeroAletras(ByVal value As Double) As String
         Dim s As String
+        ' A negative amount is read as its size after MENOS.
+        If value < 0 Then Return "MENOS " & NumeroAletras(-value)
         value = Int(value)
 
         Select Case value
@@ -165,7 +167,9 @@ Public Class Cadenas
 
     Public Function CantidadEnMoneda(ByVal Monto As Double, Optional ByVal NombreMoneda As String = "PESOS MEXICANOS", Optional ByVal AbreviaturaMoneda As String = "MXN", Optional ByVal Fracciones As String = "100") As String
         Dim Resto As Short
-        Resto = CShort((Monto - Int(Monto)) * 100)
+        ' Rounded to cents first, so that cents that round to 100 carry into the whole part.
+        Monto = Math.Round(Monto, 2)
+        Resto = CShort(Math.Abs(Monto - Fix(Monto)) * 100)
         CantidadEnMoneda = "(" & NumeroAletras(Monto) & Space(1) & NombreMoneda & Space(1) & Resto.ToString.PadLeft(2, "0") & "/" & Fracciones & Space(1) & AbreviaturaMoneda & ")"
     End Function
 End Class

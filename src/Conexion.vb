@@ -118,6 +118,7 @@ Public Class Conexion
                         frmInicio.Refresh()
                         Exit Do
                     Else
+                        Call CerrarSplash()
                         .cRuta = Nothing
                     End If
                 End If
@@ -218,7 +219,8 @@ Public Class Conexion
                         Exit Do
                     Else
                         .AgregaCampo("Usuario", Usuario, "'")
-                        .AgregarRegistro(cnn, "usuariosconectados", True) 'Lo crea
+                        ' A row that cannot be added ends the search: without it there is no Id.
+                        If Not .AgregarRegistro(cnn, "usuariosconectados", True) Then Exit Function 'Lo crea
                     End If
                 Loop
                 If .AbrirBdD(cnn, deBdD, Nothing, True) Then 'Actualiza

@@ -52,7 +52,7 @@ Public Class DeINIs
                         Else
                             Dim inIgual As Integer = InStr(stResultado, "=")
                             If inIgual > 0 Then
-                                stResultado = Left(stResultado, inIgual - 1)
+                                stResultado = Trim(Left(stResultado, inIgual - 1))
                                 If LCase(stResultado) = LCase(Llave) Then
                                     Existe = True
                                     Exit Do

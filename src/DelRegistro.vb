@@ -49,11 +49,14 @@ Public Class DelRegistro
                     End If
                 Catch ex As Exception
 
+                Finally
+                    If RegistroP0W2 IsNot Nothing Then RegistroP0W2.Close()
                 End Try
             Next
         Catch ex As Exception
 
         End Try
+        If RegistroP0W IsNot Nothing Then RegistroP0W.Close()
         Return stResultado
     End Function
     ''' <summary>
@@ -71,6 +74,7 @@ Public Class DelRegistro
             Catch ex As Exception
 
             End Try
+            If RegistroP0W IsNot Nothing Then RegistroP0W.Close()
         End If
         Return stValor
 

@@ -31,7 +31,7 @@ Public Class PruebasArranque
         Dim AU As New AuxiliarUsuarios, cnn As New Odbc.OdbcConnection
         deBdD.AbrirBdD(cnn, deBdD)
         deBdD.AgregaCampo("Usuario", AU.EscribeUsuario("ANA"), Nothing)
-        deBdD.AgregaCampo("Nombre", AU.EscribeNombre("Ana López"), Nothing)
+        deBdD.AgregaCampo("Nombre", AU.EscribeNombre("Ana O'Brien López"), Nothing)
         deBdD.AgregaCampo("Codigo", AU.EscribePassword("secreta"), Nothing)
         deBdD.AgregaCampo("Modulos", AU.EscribeModulos("SNS"), Nothing)
         deBdD.AgregaCampo("MasDatos", AU.EscribeMasDatos("extra"), Nothing)
@@ -50,7 +50,7 @@ Public Class PruebasArranque
         Assert.True(Conex.PedirUsuario(deBdD, AU, Usuario))
         Ventanas.Verificar()
         Assert.Equal("ANA", Usuario.Usuario)
-        Assert.Equal("Ana López", AU.objNombre)
+        Assert.Equal("Ana O'Brien López", AU.objNombre)
         Assert.Equal("SNS", Usuario.Modulos)
         Assert.Equal("extra", Usuario.MasDatos)
         Assert.Equal(255, Usuario.ColorFondo)

@@ -37,6 +37,13 @@ Public Class PruebasBasesDD
         Assert.Equal(Id, Conex.RegistraIngreso(deBdD, cnn, "PC\ANA", "yyyy/MM/dd"))
         Assert.Equal("PC\ANA", Fila(deBdD, "SELECT Usuario FROM usuariosconectados WHERE Id = " & Id)(0))
         Assert.Equal(3L, CLng(Escalar(deBdD, "SELECT COUNT(*) FROM usuariosconectados")))
+
+        ' A user name longer than the column: one error and no entry
+        Ventanas.CerrarMensaje()
+        Assert.Equal(0S, Conex.RegistraIngreso(deBdD, cnn, New String("X"c, 51), "yyyy/MM/dd"))
+        Ventanas.Verificar()
+        Assert.Equal({"ERROR"}, Ventanas.Titulos)
+        Assert.Equal(3L, CLng(Escalar(deBdD, "SELECT COUNT(*) FROM usuariosconectados")))
     End Sub
 
     <Fact>
@@ -128,7 +135,7 @@ Public Class PruebasBasesDD
         deBdD.AgregaCampo("Nombre", "Sal de mar's")
         deBdD.AgregaCampo("Precio", "7.5", Nothing)
         deBdD.ActualizarRegistro(cnn, "articulos", "Id = 1")
-        Assert.Equal("UPDATE articulos SET Nombre='Sal de mar""s',Precio=7.5  WHERE Id = 1", deBdD.SentenciaSQL)
+        Assert.Equal("UPDATE articulos SET Nombre=?,Precio=7.5  WHERE Id = 1", deBdD.SentenciaSQL)
         deBdD.AgregaCampo("Precio", "20.5", Nothing)
         deBdD.ActualizarRegistro(cnn, "articulos", "WHERE Id = 2")
         Assert.Equal(20.5, Fila(deBdD, "SELECT Precio FROM articulos WHERE Id = 2")(0))
@@ -138,7 +145,7 @@ Public Class PruebasBasesDD
         Dim Nombres As New List(Of String)
         While Lector.Read : Nombres.Add(Lector(0)) : End While
         Lector.Close()
-        Assert.Equal({"Sal de mar""s", "Café", "Azúcar"}, Nombres)
+        Assert.Equal({"Sal de mar's", "Café", "Azúcar"}, Nombres)
         Assert.False(deBdD.EjecutarConsulta(Lector, cnn, "SELECT * FROM articulos WHERE Precio > 100"))
         Lector.Close()
 

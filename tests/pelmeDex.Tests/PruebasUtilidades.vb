@@ -11,13 +11,15 @@ Public Class PruebasUtilidades
             {101, "CIENTO UN"}, {300, "TRESCIENTOS"}, {500, "QUINIENTOS"}, {999, "NOVECIENTOS NOVENTA Y NUEVE"},
             {1000, "MIL"}, {1515, "MIL QUINIENTOS QUINCE"}, {2000, "DOS MIL"}, {32700, "TREINTA Y DOS MIL SETECIENTOS"},
             {1000000, "UN MILLON"}, {1200000, "UN MILLON DOSCIENTOS MIL"}, {2000000, "DOS MILLONES"}, {2500000, "DOS MILLONES QUINIENTOS MIL"},
-            {1000000000000.0, "UN BILLON"}, {3000000000000.0, "TRES BILLONES"}}
+            {1000000000000.0, "UN BILLON"}, {3000000000000.0, "TRES BILLONES"}, {-5, "MENOS CINCO"}}
         For Each Par As KeyValuePair(Of Double, String) In Numeros
             Assert.Equal(Par.Value, Cad.NumeroAletras(Par.Key))
         Next
         Assert.Equal("(MIL DOSCIENTOS TREINTA Y CUATRO PESOS MEXICANOS 56/100 MXN)", Cad.CantidadEnMoneda(1234.56))
         Assert.Equal("(UN DOLARES 05/100 USD)", Cad.CantidadEnMoneda(1.05, "DOLARES", "USD"))
         Assert.Equal("(DOS MILLONES PESOS MEXICANOS 00/100 MXN)", Cad.CantidadEnMoneda(2000000))
+        Assert.Equal("(SEIS PESOS MEXICANOS 00/100 MXN)", Cad.CantidadEnMoneda(5.996))
+        Assert.Equal("(MENOS CINCO PESOS MEXICANOS 25/100 MXN)", Cad.CantidadEnMoneda(-5.25))
 
         Dim Filtro As String = "SELECT * FROM t"
         Cad.SumaWhereAnd(Filtro, "a=1")
