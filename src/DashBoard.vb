@@ -63,6 +63,7 @@ Public Class DashBoard
         For lc = 0 To mBotones.Length - 1
             With mBotones(lc)
                 .Parent.Controls.Remove(mBotones(lc))
+                .Dispose()
             End With
         Next
         ' An empty array makes the next CrearBoton start again under the logo panel.
@@ -219,8 +220,14 @@ Public Class DashBoard
                 ' reported in a message box and not rethrown.
                 CallByName(mvObjProcedimientos, Procedimiento, CallType.Method, NombreBoton)
             Catch ex As Exception
+                ' An object that is missing or has no Name is named by its type.
+                Dim stObjeto As String = TypeName(mvObjProcedimientos)
+                Try
+                    stObjeto = mvObjProcedimientos.name
+                Catch
+                End Try
                 MsgBox("Sucedió un error al intentar ejecutar el método «" &
-                       Procedimiento & "()», con el objeto «" & mvObjProcedimientos.name & "»." & vbNewLine & vbNewLine &
+                       Procedimiento & "()», con el objeto «" & stObjeto & "»." & vbNewLine & vbNewLine &
                        "El método, o el objeto, es incorrecto; o tiene errores en el código.",
                        MsgBoxStyle.Critical, "Error detectado")
             End Try

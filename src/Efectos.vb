@@ -6,6 +6,7 @@ Public Class Efectos
     ''' Returns a GDI region handle; RedondearBordes turns it into a Region.
     ''' </summary>
     Private Declare Function CreateRoundRectRgn Lib "Gdi32.dll" (ByVal nLeftRect As Int32, ByVal nTopRect As Int32, ByVal nRightRect As Int32, ByVal nBottomRect As Int32, ByVal nWidthEllipse As Int32, ByVal nHeightEllipse As Int32) As IntPtr
+    Private Declare Function DeleteObject Lib "Gdi32.dll" (ByVal hObject As IntPtr) As Boolean
 
     ''' <summary>
     ''' The MDI client area is its own MdiClient control, so setting only the form's BackColor would
@@ -50,6 +51,7 @@ Public Class Efectos
             ' The Graphics belongs to the paint event: disposing it here broke the painting of the
             ' transparent controls that follow (MsgBoxJL's message and icon).
             Guia.Dispose()
+            GradBrush.Dispose()
 
         Catch ex As Exception
         End Try
@@ -61,6 +63,9 @@ Public Class Efectos
     ''' each value to 32767.
     ''' </summary>
     Public Function RedondearBordes(ByVal Ancho As Short, ByVal Alto As Short, ByVal FactorAncho As Short, ByVal FactorAlto As Short) As Region
-        Return Region.FromHrgn(CreateRoundRectRgn(0, 0, Ancho, Alto, FactorAncho, FactorAlto))
+        ' FromHrgn copies the region, so the handle is deleted after it.
+        Dim hRegion As IntPtr = CreateRoundRectRgn(0, 0, Ancho, Alto, FactorAncho, FactorAlto)
+        RedondearBordes = Region.FromHrgn(hRegion)
+        DeleteObject(hRegion)
     End Function
 End Class

@@ -479,6 +479,8 @@ Public Class MsgBoxJL
                 'con los eventos anidados, el formulario y el botón deben estar visibles
                 'por eso lo pongo en show.
                 'Los controles se añaden aquí porque da problemas sino con asignarles el Padre
+                ' Removed first, so that a window shown again calls EventoClick once a click.
+                RemoveHandler Comando.Click, AddressOf EventoClick
                 AddHandler Comando.Click, AddressOf EventoClick
                 WinMsg.Controls.Add(Comando)
 
@@ -504,14 +506,15 @@ Public Class MsgBoxJL
                     PicIcon.Image = SystemIcons.Question.ToBitmap()
             End Select
 
-            ' This clears the 35 px icon at x = 8. It has to happen before AjustaTamaño so the
-            ' measured width includes the shift.
-            If WinIcon <> MessageBoxIcon.None Then LblMensaje.Left += 35
+            ' This clears the 35 px icon at x = 8, from the label's own place at 12, also when the window
+            ' is shown again. It has to happen before AjustaTamaño so the measured width includes the shift.
+            LblMensaje.Left = If(WinIcon <> MessageBoxIcon.None, 12 + 35, 12)
 
             'Segundos
             If mvSegundos > 0 Then
                 lblSegundos.BackColor = LblHeader.BackColor
                 ElTimer.Enabled = True
+                RemoveHandler ElTimer.Tick, AddressOf EventoTick
                 AddHandler ElTimer.Tick, AddressOf EventoTick
             End If
 

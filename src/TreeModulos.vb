@@ -26,6 +26,7 @@ Public Class TreeModulos
                 End If
             End While
         End If
+        rstA.Close()
     End Sub
 
     Private Sub MarcaDesmarcaHijos(ByVal NodoPadre As TreeNode, ByVal blValor As Boolean)

@@ -282,10 +282,11 @@ Public Class deFormularios
         End If
         If Not IsNothing(btnMinimizar) Then
             With btnMinimizar
-                .Top = btnCerrar.Top
-                .Width = btnCerrar.Width
-                .Height = btnCerrar.Height
-                .Left = (btnCerrar.Left) - .Width - 5
+                ' The close button's size; without a close button it takes the close button's place.
+                .Top = 1
+                .Width = 29
+                .Height = 23
+                .Left = If(IsNothing(btnCerrar), frmMDI.Width, btnCerrar.Left) - .Width - 5
                 .Visible = True
             End With
         End If

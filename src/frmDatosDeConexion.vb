@@ -91,6 +91,7 @@ Public Class frmDatosDeConexion
         Else
             MsgBox("Es necesario reiniciar este programa para que los cambios surtan efecto", MsgBoxStyle.Information, "El programa se cerrará")
             blContinuar = False
+            Me.Close()
         End If
 
         oCifrador = Nothing

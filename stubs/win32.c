@@ -2,7 +2,7 @@
  * (mapped by pelmeDex.dll.config). GetSystemTime reads the UTC clock. ReleaseCapture and SendMessage
  * do nothing: moving and sizing a window belongs to the window manager. CreateRoundRectRgn builds
  * the rounded region with libgdiplus and returns libgdiplus' own region, which is what
- * Region.FromHrgn takes under Mono. */
+ * Region.FromHrgn takes (and copies) under Mono; DeleteObject deletes such a region. */
 #include <time.h>
 
 typedef void *GpPath, *GpRegion;
@@ -12,6 +12,7 @@ int GdipAddPathRectangle(GpPath path, float x, float y, float width, float heigh
 int GdipClosePathFigure(GpPath path);
 int GdipCreateRegionPath(GpPath path, GpRegion *region);
 int GdipDeletePath(GpPath path);
+int GdipDeleteRegion(GpRegion region);
 
 typedef struct {
 	short wYear, wMonth, wDayOfWeek, wDay, wHour, wMinute, wSecond, wMilliseconds;
@@ -58,4 +59,9 @@ GpRegion CreateRoundRectRgn(int left, int top, int right, int bottom, int widthE
 	GdipCreateRegionPath(path, &region);
 	GdipDeletePath(path);
 	return region;
+}
+
+int DeleteObject(GpRegion region)
+{
+	return GdipDeleteRegion(region) == 0;
 }

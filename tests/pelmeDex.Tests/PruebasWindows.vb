@@ -80,6 +80,20 @@ Public Class PruebasWindows
         Assert.Equal({"Atención", "Error"}, Ventanas.Titulos)
         Assert.False(Dialogo.blContinuar)
         Assert.Equal("pelmedex_probar", Escalar(Conexion(), "SHOW DATABASES LIKE 'pelmedex_probar'"))
+
+        ' Outside the start, another server is saved and the dialog closes for the restart
+        Dialogo = New frmDatosDeConexion With {.deBdD = New BasesDD With {.cRuta = "otro"}, .stElIni = Ini}
+        Ventanas.Responder("frmDatosDeConexion", Sub(f)
+                                                     Llenar(f, Clave, "pelmedex_probar")
+                                                     Pulsar(f, "Button1")
+                                                     Assert.False(f.Visible)
+                                                 End Sub)
+        Ventanas.CerrarMensaje()
+        Dialogo.ShowDialog()
+        Ventanas.Verificar()
+        Assert.Equal({"El programa se cerrará"}, Ventanas.Titulos)
+        Assert.False(Dialogo.blContinuar)
+        Assert.Equal(Servidor, New Criptografia().Desencripta(New DeINIs().LeeIni("Conexión", "Ruta", Ini)))
     End Sub
 
     <Fact>
