@@ -645,17 +645,17 @@ Public Class BasesDD
 		cmRegPrs = cmdos.ExecuteReader
 		If Not cmRegPrs.Read Then
 			stSTR = "INSERT INTO " & stTabla & " (Dato, Contenido, Tipo, Comentario) VALUES(?,?,?,?)"
-			If stTipo.ToUpper = "C" Or stTipo = "R" Then
+			If stTipo.ToUpper = "C" Or stTipo.ToUpper = "R" Then
 				stContenido = vValor & ""
 			ElseIf stTipo.ToUpper = "N" Then
 				stContenido = vValor & ""
-			ElseIf stTipo.ToUpper = "F" Or stTipo = "D" Then
+			ElseIf stTipo.ToUpper = "F" Or stTipo.ToUpper = "D" Then
 				If IsDate(vValor) Then
 					stContenido = Format(CDate(vValor), "yyyy-MM-dd")
 				Else
 					stContenido = "0000-00-00"
 				End If
-			ElseIf stTipo.ToUpper = "L" Or stTipo = "B" Then
+			ElseIf stTipo.ToUpper = "L" Or stTipo.ToUpper = "B" Then
 				stContenido = IIf(vValor, "1", "0")
 			End If
 			cmRegPrs.Close()

@@ -87,7 +87,7 @@ Public Class PruebasBasesDD
         deBdD.IniciaDato("empresa", "Otra", "C", "", cnn)
         deBdD.IniciaDato("Abierto", True, "B", "", cnn)
         deBdD.IniciaDato("Cerrado", False, "B", "", cnn)
-        deBdD.IniciaDato("Inicio", "2026-01-31", "D", "", cnn)
+        deBdD.IniciaDato("Inicio", "2026-01-31", "d", "", cnn)
         Assert.Equal("Abarrotes", deBdD.LeeDato("Empresa", cnn))
         Assert.Equal("Nombre", deBdD.LeeDato("Empresa", cnn, , True))
         Assert.Equal(16.0, deBdD.LeeDato("Iva", cnn))
