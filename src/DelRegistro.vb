@@ -99,7 +99,8 @@ Public Class DelRegistro
         End If
 
         Try
-            rk.SetValue(stValorRegistro, stDato)
+            ' An unset value, such as an empty password, is written empty.
+            rk.SetValue(stValorRegistro, stDato & "")
         Catch ex As Exception
             MsgBox("Error " & ex.Message)
         End Try

@@ -60,6 +60,8 @@ Public Class PruebasUtilidades
         Dim Reg As New DelRegistro
         Reg.GrabarCadena("Software\pelmeDex\Prueba", "Valor", "uno")
         Assert.Equal("uno", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\pelmeDex\Prueba").GetValue("Valor"))
+        Reg.GrabarCadena("Software\pelmeDex\Prueba", "Valor", Nothing)
+        Assert.Equal("", Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\pelmeDex\Prueba").GetValue("Valor"))
         Reg.GrabarCadena("SOFTWARE\Dicom\Programa1", "Ruta", "/opt/uno", DelRegistro.Direcs.LOCAL_MACHINE)
         Reg.GrabarCadena("SOFTWARE\Dicom\Programa2", "Ruta", "/opt/Dos", DelRegistro.Direcs.LOCAL_MACHINE)
         Reg.GrabarCadena("SOFTWARE\Dicom\SinRuta", "Otro", "x", DelRegistro.Direcs.LOCAL_MACHINE)
