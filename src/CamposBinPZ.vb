@@ -1,8 +1,8 @@
 Public Class CamposBinPZ
     ''' <summary>
     ''' Rebuilds a file from the rows whose key equals stArchivoRpt, appending the campoTexto chunks
-    ''' in campoNumero order. Returns False if the query does not open. No rows gives an empty file
-    ''' and True.
+    ''' in campoNumero order. Returns False if the query does not open or finds no rows, and then
+    ''' writes no file.
     ''' </summary>
     Public Function ExtraeRPT(ByVal deBdD As BasesDD, ByVal stArchivoRpt As String, ByVal laConn As System.Data.Odbc.OdbcConnection, ByVal laTabla As String, ByVal campoLlave As String, ByVal campoNumero As String, ByVal campoTexto As String, ByVal enQueRuta As String, Optional ByVal conOtroNombre As String = Nothing) As Boolean
         ExtraeRPT = False
