@@ -67,7 +67,8 @@ Partial Public Class frmRestauracion
             lblMonitor.Text += resultado + Chr(13) + Chr(10)
             lblMonitor.Text += "Id del proceso " + pro.Id.ToString + Chr(13) + Chr(10)
             lblMonitor.Text += "Finalizado a las " + pro.ExitTime.ToLongTimeString
-            ' With --force mysql runs every statement, and ends with an error code if one failed.
+            ' mysql ends with an error code when it cannot connect or read the dump; with --force a
+            ' failed statement alone still ends with 0.
             If pro.ExitCode <> 0 Then
                 mvError = "Error:" + Chr(13) + Chr(10) + comando + " terminó con el código " + pro.ExitCode.ToString
                 lblMonitor.Text += Chr(13) + Chr(10) + mvError
