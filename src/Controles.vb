@@ -90,9 +90,9 @@ Public Class Controles
     End Sub
 
     Public Sub Teclas(ByVal KeyCode As Integer)
-        If KeyCode = 38 Then
+        If KeyCode = Keys.Up Then
             SendKeys.Send("+{TAB}")
-        ElseIf KeyCode = 40 Then
+        ElseIf KeyCode = Keys.Down Then
             SendKeys.Send("{TAB}")
         End If
     End Sub

@@ -435,9 +435,9 @@ Public Class MsgBoxJL
 
             If BotonesActual = 0 Then
                 AgregarBoton("Aceptar")
-                ' A MessageBoxIcon value of 0 is None. The automatic "Aceptar" button gets the
-                ' information icon only when no icon was chosen.
-                If WinIcon = 0 Then WinIcon = MessageBoxIcon.Information
+                ' The automatic "Aceptar" button gets the information icon only when no icon was
+                ' chosen.
+                If WinIcon = MessageBoxIcon.None Then WinIcon = MessageBoxIcon.Information
                 BotonesActual = 1
             End If
 

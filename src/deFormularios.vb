@@ -89,21 +89,21 @@ Public Class deFormularios
         Select Case direction
 
             Case ResizeDirection.Left
-                hook = &HAI
+                hook = HTLEFT
             Case ResizeDirection.TopLeft
-                hook = &HDI
+                hook = HTTOPLEFT
             Case ResizeDirection.Top
-                hook = &HCI
+                hook = HTTOP
             Case ResizeDirection.TopRight
-                hook = &HEI
+                hook = HTTOPRIGHT
             Case ResizeDirection.Right
-                hook = &HBI
+                hook = HTRIGHT
             Case ResizeDirection.BottomRight
-                hook = &H11I
+                hook = HTBOTTOMRIGHT
             Case ResizeDirection.Bottom
-                hook = &HFI
+                hook = HTBOTTOM
             Case ResizeDirection.BottomLeft
-                hook = &H10I
+                hook = HTBOTTOMLEFT
         End Select
         If hook <> -1 Then
 

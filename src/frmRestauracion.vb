@@ -31,7 +31,7 @@ Partial Public Class frmRestauracion
         Dim resultado As String
         Me.Cursor = Cursors.WaitCursor
 
-        lblMonitor.Text = "Efectuando restauración... " + Chr(13) + Chr(10)
+        lblMonitor.Text = "Efectuando restauración... " + vbCrLf
         Me.Refresh()
 
         pro.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -45,9 +45,9 @@ Partial Public Class frmRestauracion
         pro.StartInfo.Arguments = argumento
 
         Try
-            lblMonitor.Text += "Restaurando " + mvBdDaRestaurar + Chr(13) + Chr(10)
-            lblMonitor.Text += "Archivo de respaldo " + mvNombreArch + Chr(13) + Chr(10)
-            lblMonitor.Text += "Iniciado a las " + Format(Now, "long time") + Chr(13) + Chr(10)
+            lblMonitor.Text += "Restaurando " + mvBdDaRestaurar + vbCrLf
+            lblMonitor.Text += "Archivo de respaldo " + mvNombreArch + vbCrLf
+            lblMonitor.Text += "Iniciado a las " + Format(Now, "long time") + vbCrLf
 
             Application.DoEvents()
             Dim archivoResp As String = mvNombreArch
@@ -64,20 +64,20 @@ Partial Public Class frmRestauracion
             resultado = lectura.Result
 
             pro.WaitForExit()
-            lblMonitor.Text += resultado + Chr(13) + Chr(10)
-            lblMonitor.Text += "Id del proceso " + pro.Id.ToString + Chr(13) + Chr(10)
+            lblMonitor.Text += resultado + vbCrLf
+            lblMonitor.Text += "Id del proceso " + pro.Id.ToString + vbCrLf
             lblMonitor.Text += "Finalizado a las " + pro.ExitTime.ToLongTimeString
             ' mysql ends with an error code when it cannot connect or read the dump; with --force a
             ' failed statement alone still ends with 0.
             If pro.ExitCode <> 0 Then
-                mvError = "Error:" + Chr(13) + Chr(10) + comando + " terminó con el código " + pro.ExitCode.ToString
-                lblMonitor.Text += Chr(13) + Chr(10) + mvError
+                mvError = "Error:" + vbCrLf + comando + " terminó con el código " + pro.ExitCode.ToString
+                lblMonitor.Text += vbCrLf + mvError
                 byRetorno = 3
             End If
             pro.Close()
 
         Catch ex As Exception
-            lblMonitor.Text = "Error:" + Chr(13) + Chr(10) + ex.Message
+            lblMonitor.Text = "Error:" + vbCrLf + ex.Message
             mvError = lblMonitor.Text
             byRetorno = 3
             ' The program may be running already: closing its input lets it end, and Close releases it.
