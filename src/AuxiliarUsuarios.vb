@@ -395,16 +395,14 @@ Public Class AuxiliarUsuarios
             If .AbrirBdD(dbLocal, deBdD) Then
                 If .LastRec(dbLocal, "usuarios") = 0 Then
                     'crear usuario supervisor
-                    Dim Cual As AuxiliarUsuarios = Me
                     'debe existir este usuario por default, que solo sirve para admin
-                    .AgregaCampo("Usuario", Cual.EscribeUsuario("SUPERVISOR"), Nothing)
-                    .AgregaCampo("Nombre", Cual.EscribeNombre("ADMINISTRADOR DEL SISTEMA"), Nothing)
-                    .AgregaCampo("Codigo", Cual.EscribePassword("SUPERVISOR"), Nothing)
+                    .AgregaCampo("Usuario", EscribeUsuario("SUPERVISOR"), Nothing)
+                    .AgregaCampo("Nombre", EscribeNombre("ADMINISTRADOR DEL SISTEMA"), Nothing)
+                    .AgregaCampo("Codigo", EscribePassword("SUPERVISOR"), Nothing)
                     Dim shModulos As New String("S"c, shNumeroModulos)
-                    .AgregaCampo("Modulos", Cual.EscribeModulos(shModulos), Nothing)
-                    .AgregaCampo("MasDatos", Cual.EscribeUsuario(Nothing), Nothing)
+                    .AgregaCampo("Modulos", EscribeModulos(shModulos), Nothing)
+                    .AgregaCampo("MasDatos", EscribeUsuario(Nothing), Nothing)
                     .AgregarRegistro(dbLocal, "usuarios")
-                    Cual = Nothing
                 End If
             End If
         End With

@@ -106,7 +106,7 @@ Public Class BasesDD
 										Optional ByVal blEnDataRow As Boolean = False) As Boolean
 		Dim cmdos As Object = New Odbc.OdbcCommand
 		dtAdapter = New Odbc.OdbcDataAdapter
-		Dim s As Short, stFROM As String, stCommand As String, stTabla As String
+		Dim s As Short, stCommand As String, stTabla As String
 		Dim bbdd As Boolean
 
 		'stconsulta debirá tener dentro la primer palabra con FROM y debemos quitarle el prim item que sería a tabla
@@ -163,8 +163,8 @@ Public Class BasesDD
 	''' la base de datos que se usará. Falso si así es la creación o conexión de esa base. </param>
 	''' <returns>Verdadero si no hubo error innato, Falso si sí.</returns>
 	Private Function EjecutarSQL_(ByVal deBdD As BasesDD, ByVal stSQL As String, Optional ByVal blEnBaseDeDatos As Boolean = True) As Boolean
-		Dim cmdos As Object = New Object
-		Dim cnn As Object = New Object
+		Dim cmdos As Object
+		Dim cnn As Object
 		Dim sí As Boolean = False
 		mvSentenciaSQL = stSQL
 		cmdos = New Odbc.OdbcCommand
@@ -298,7 +298,7 @@ Public Class BasesDD
 	''' <returns>Verdadero si se pudo leer la tabla, Falso si algo no estaba bien</returns>
 	Public Function AbrirDataRow(ByVal cnn As Object, ByRef dtRow As DataRow, ByVal stConsulta As String,
 								 Optional ByVal stCampos As String = "*") As Boolean
-		Dim dtAdapter As Object = New Object
+		Dim dtAdapter As Object = Nothing
 		Dim dtSet As DataSet = New DataSet
 		mvSentenciaSQL = stConsulta
 		AbrirDataRow = AbrirTablaDataRow_(dtAdapter, dtSet, cnn, stConsulta, stCampos, dtRow, True)
@@ -358,8 +358,8 @@ Public Class BasesDD
 		Try
 			'Primero abrimos la tabla correspondiente
 			Dim Ds As New DataSet
-			Dim Da As Object = New Object
-			Dim Dr As Object = New Object
+			Dim Da As Object
+			Dim Dr As Object
 			Da = New Odbc.OdbcDataAdapter
 			Dim cmdbldr As Odbc.OdbcCommandBuilder
 			Dim fs As FileStream
@@ -399,7 +399,7 @@ Public Class BasesDD
 	''' <param name="stTabla">Tabla del registro a actualizar</param>
 	''' <param name="stCondicion">Condición que se tomará para localizar el registro</param>
 	Public Sub ActualizarRegistro(ByRef cnn As Object, ByVal stTabla As String, Optional ByVal stCondicion As String = Nothing)
-		Dim cmdos As Object = New Object
+		Dim cmdos As Object
 		Dim cbCampo As Campos
 		Dim stSQL As String
 		Dim i As Short = 1
@@ -461,7 +461,7 @@ Public Class BasesDD
 	''' <param name="AvisarSiHayError">Verdadero Si se quiere que se presente el error. False para que no</param>
 	Public Function AgregarRegistro(ByRef cnn As Object, ByVal stTabla As String, Optional ByVal AvisarSiHayError As Boolean = True) As Boolean
 		AgregarRegistro = True
-		Dim cmdos As Object = New Object
+		Dim cmdos As Object
 		Dim cbCampo As Campos
 		Dim stSQL As String
 		Dim stCampos, stValores As String
@@ -512,7 +512,7 @@ Public Class BasesDD
 	''' <param name="stConsulta">Sentencia que se empleará para la consulta. Debe venir el SELECT</param>
 	''' <returns>Verdadero si se ejecutó bién, falso si no tuvo éxito o no había registros o cualquier otra casusa</returns>
 	Public Function EjecutarConsulta(ByRef drRegis As Object, ByRef cnn As Object, ByVal stConsulta As String) As Boolean
-		Dim cmDos As Object = New Object
+		Dim cmDos As Object
 		mvSentenciaSQL = stConsulta
 		cmDos = New Odbc.OdbcCommand(stConsulta, cnn)
 		drRegis = cmDos.ExecuteReader
@@ -548,8 +548,6 @@ Public Class BasesDD
 	''' <param name="stFuncionYcampos">Función que se quiere emplear (sin paréntesis) y Campos que se tomarán en cuenta</param>
 	''' <returns>Valor del resultado</returns>
 	Public Function FuncionSQL(ByRef cnn As Object, ByVal stConsulta As String, ByVal stFuncionYcampos As String) As Object
-		Dim cmDos As Object = New Object
-		Dim cmdos1 As Odbc.OdbcCommand = New Odbc.OdbcCommand
 		FuncionSQL = New Odbc.OdbcCommand("SELECT " & stFuncionYcampos & " FROM " & stConsulta, cnn).ExecuteScalar & Nothing
 	End Function
 	''' <summary>
@@ -564,7 +562,7 @@ Public Class BasesDD
 	''' <remarks>Arreglado el 9.V.2010</remarks>
 	Public Function GrabaDato(ByVal sDato As String, ByVal vValor As Object,
 							  ByRef BdD As Object, Optional ByVal stTabla As String = "configuracion") As String
-		Dim cmRegPrs As Object = New Object
+		Dim cmRegPrs As Object
 		Dim cmdos As Object = New Odbc.OdbcCommand
 		Dim Tipo As String, stSTR As String = Nothing
 		Dim stContenido As String = Nothing
@@ -603,7 +601,6 @@ Public Class BasesDD
 		GrabaDato = stSTR
 	End Function
 	Public Function HayBaseDD(ByRef BD As Odbc.OdbcConnection, ByVal stBaseDD As String) As Boolean
-		Dim cmdos As Odbc.OdbcCommand = New Odbc.OdbcCommand
 		Dim drRegis As Odbc.OdbcDataReader = Nothing
 		HayBaseDD = False
 		mvSentenciaSQL = "SHOW DATABASES LIKE '" + stBaseDD + "'"
@@ -611,7 +608,7 @@ Public Class BasesDD
 		drRegis.Close()
 	End Function
 	Public Function HayTabla(ByRef BD As Odbc.OdbcConnection, ByVal stTabla As String) As Boolean
-		Dim cmdos As Odbc.OdbcCommand = New Odbc.OdbcCommand
+		Dim cmdos As Odbc.OdbcCommand
 		Dim drRegis As Odbc.OdbcDataReader
 		HayTabla = False
 		mvSentenciaSQL = "SHOW TABLES"
@@ -635,7 +632,7 @@ Public Class BasesDD
 	Public Sub IniciaDato(ByVal sDato As String, ByVal vValor As Object, ByVal stTipo As String, ByVal stComentario As String,
 						  ByRef BdD As Object, Optional ByVal stTabla As String = "configuracion")
 		Dim cmdos As Object
-		Dim cmRegPrs As Object = New Object
+		Dim cmRegPrs As Object
 		Dim stSTR As String = Nothing
 		Dim stContenido As String = Nothing
 		cmdos = New Odbc.OdbcCommand
@@ -685,7 +682,7 @@ Public Class BasesDD
 	''' <param name="cnn">Conexión con la que se hará la consulta</param>
 	''' <param name="stConsulta">La tabla o consulta que se usarán. debe ser de las llamadas QueryDef</param>
 	Public Function LastRec(ByRef cnn As Object, ByVal stConsulta As String) As Integer
-		Dim drRegis As Object = New Object
+		Dim drRegis As Object = Nothing
 		mvSentenciaSQL = "SELECT COUNT(*) FROM " + stConsulta
 		If AbrirConsulta(drRegis, cnn, mvSentenciaSQL) Then
 			LastRec = drRegis(0)

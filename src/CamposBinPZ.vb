@@ -21,10 +21,8 @@ Public Class CamposBinPZ
                 ' Creating and closing the file empties it, so the appends below start at zero bytes.
                 Dim vlRpt As New IO.FileStream(conOtroNombre, IO.FileMode.Create)
                 vlRpt.Close()
-                Dim vlTmp As Integer
                 While laConsulta.Read
                     deBdD.ExtraerArchivoBLOB(laConsulta.Item(campoTexto), vlTmpRpt)
-                    vlTmp = FileLen(vlTmpRpt)
                     Dim vlTmpAry As Byte() = My.Computer.FileSystem.ReadAllBytes(vlTmpRpt)
                     My.Computer.FileSystem.WriteAllBytes(conOtroNombre, vlTmpAry, True)
                     System.Windows.Forms.Application.DoEvents()
