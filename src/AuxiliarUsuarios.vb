@@ -65,11 +65,11 @@ Public Class AuxiliarUsuarios
 
         End Try
     End Sub
-    Private Function RitornoEscribe(ByVal Valor As String, ByVal ElCodec As String) As String
+    Private Function RetornoEscribe(ByVal Valor As String, ByVal ElCodec As String) As String
         Valor = Replace(Replace(Valor, "\", "\\"), "'", "''")
         Return "ENCODE('" & Valor & "','" & ElCodec & "')"
     End Function
-    Private Function RitornoLee(ByVal Campo As String, ByVal ElCodec As String, ByVal blComoAS As Boolean) As String
+    Private Function RetornoLee(ByVal Campo As String, ByVal ElCodec As String, ByVal blComoAS As Boolean) As String
         Dim strCadena As String
 
         strCadena = "DECODE(" & Campo & ",'" & ElCodec & "')"
@@ -106,61 +106,61 @@ Public Class AuxiliarUsuarios
         'Esta función me retorna la expresion para escribir el campo
         'codificando el valor que pasé como argumento
         Get
-            Return RitornoEscribe(ValorParaElCampo, mvCodecUsuario)
+            Return RetornoEscribe(ValorParaElCampo, mvCodecUsuario)
         End Get
     End Property
     Public ReadOnly Property EscribeModulos(ByVal ValorParaElCampo As String) As String
         'Esta función me retorna la expresion para escribir el campo
         'codificando el valor que pasé como argumento
         Get
-            Return RitornoEscribe(ValorParaElCampo, mvCodecModulos)
+            Return RetornoEscribe(ValorParaElCampo, mvCodecModulos)
         End Get
     End Property
     Public ReadOnly Property EscribeNombre(ByVal ValorParaElCampo As String) As String
         'Esta función me retorna la expresion para escribir el campo
         'codificando el valor que pasé como argumento
         Get
-            Return RitornoEscribe(ValorParaElCampo, mvCodecNombre)
+            Return RetornoEscribe(ValorParaElCampo, mvCodecNombre)
         End Get
     End Property
     Public ReadOnly Property EscribePassword(ByVal ValorParaElCampo As String) As String
         'Esta función me retorna la expresion para escribir el campo
         'codificando el valor que pasé como argumento
         Get
-            Return RitornoEscribe(ValorParaElCampo, mvCodecPassword)
+            Return RetornoEscribe(ValorParaElCampo, mvCodecPassword)
         End Get
     End Property
     Public ReadOnly Property EscribeUsuario(ByVal ValorParaElCampo As String) As String
         'Esta función me retorna la expresion para escribir el campo
         'codificando el valor que pasé como argumento
         Get
-            Return RitornoEscribe(ValorParaElCampo, mvCodecUsuario)
+            Return RetornoEscribe(ValorParaElCampo, mvCodecUsuario)
         End Get
     End Property
 
     Public ReadOnly Property LeeMasDatos() As String
         Get
-            Return RitornoLee("MasDatos", mvCodecUsuario, True)
+            Return RetornoLee("MasDatos", mvCodecUsuario, True)
         End Get
     End Property
     Public ReadOnly Property LeeModulos() As String
         Get
-            Return RitornoLee("Modulos", mvCodecModulos, True)
+            Return RetornoLee("Modulos", mvCodecModulos, True)
         End Get
     End Property
     Public ReadOnly Property LeeNombre() As String
         Get
-            Return RitornoLee("Nombre", mvCodecNombre, True)
+            Return RetornoLee("Nombre", mvCodecNombre, True)
         End Get
     End Property
     Public ReadOnly Property LeePassword() As String
         Get
-            Return RitornoLee("Codigo", mvCodecPassword, True)
+            Return RetornoLee("Codigo", mvCodecPassword, True)
         End Get
     End Property
     Public ReadOnly Property LeeUsuario() As String
         Get
-            Return RitornoLee("Usuario", mvCodecUsuario, True)
+            Return RetornoLee("Usuario", mvCodecUsuario, True)
         End Get
     End Property
 
@@ -248,14 +248,14 @@ Public Class AuxiliarUsuarios
         '   posicion 387-434    en grabado la contraseña
         '   posicion 486-533    en grabado el numero de serie de la unidad donde se grabo el archivo sugular
         Dim Suceso As Byte = 1
-        Dim Suciedad As DriveInfo()
+        Dim Unidades As DriveInfo()
 
-        Suciedad = DriveInfo.GetDrives()
+        Unidades = DriveInfo.GetDrives()
         Dim Ayudante As New Equipo
         Usuario = Nothing : Contraseña = Nothing : SerieUnidad = Nothing : Vencimiento = Nothing
 
         Dim strArchivo As String, Unidad As String
-        For Each LaUnidad As System.IO.DriveInfo In Suciedad
+        For Each LaUnidad As System.IO.DriveInfo In Unidades
             If LaUnidad.IsReady Then
                 Unidad = Left(LaUnidad.Name, 1)
                 strArchivo = Unidad
@@ -326,27 +326,27 @@ Public Class AuxiliarUsuarios
     Public Function CampoMasDatos() As String
         ' nos retorna la
         ' expresion para el campo SELECT DECODE....
-        Return RitornoLee("MasDatos", mvCodecUsuario, False)
+        Return RetornoLee("MasDatos", mvCodecUsuario, False)
     End Function
     Public Function CampoModulos() As String
         ' nos retorna la
         ' expresion para el campo SELECT DECODE....
-        Return RitornoLee("Modulos", mvCodecModulos, False)
+        Return RetornoLee("Modulos", mvCodecModulos, False)
     End Function
     Public Function CampoNombre() As String
         ' nos retorna la
         ' expresion para el campo SELECT DECODE....
-        Return RitornoLee("Nombre", mvCodecNombre, False)
+        Return RetornoLee("Nombre", mvCodecNombre, False)
     End Function
     Public Function CampoPassword() As String
         ' nos retorna la
         ' expresion para el campo SELECT DECODE....
-        Return RitornoLee("Codigo", mvCodecPassword, False)
+        Return RetornoLee("Codigo", mvCodecPassword, False)
     End Function
     Public Function CampoUsuario() As String
         ' nos retorna la
         ' expresion para el campo SELECT DECODE....
-        Return RitornoLee("Usuario", mvCodecUsuario, False)
+        Return RetornoLee("Usuario", mvCodecUsuario, False)
     End Function
 
     Public Function CrearAccesoElectronico(ByVal Archivo As String, ByVal Unidad As String, ByVal Usuario As String, ByVal Contraseña As String, ByVal Vence As Date) As String

@@ -104,7 +104,7 @@ Private prPermiteVacio As Boolean
 		objControles.jlEnter(e, "")
 	End Sub
 
-	Private Sub RadioButton3_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+	Private Sub RadioButton_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
 		objControles.jlEnter(e, "")
 	End Sub
 	
@@ -231,7 +231,7 @@ Private prPermiteVacio As Boolean
             i = unRadBt.Length
             ReDim Preserve unRadBt(i)
             unRadBt(i) = unControl
-            AddHandler unRadBt(i).KeyPress, AddressOf RadioButton3_KeyPress
+            AddHandler unRadBt(i).KeyPress, AddressOf RadioButton_KeyPress
             LNombre = unControl.Name.ToLower
         ElseIf TypeOf unControl Is ComboBox Then
             i = unCmbBx.Length

@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 ''' BuscarRegistroP0W is kept for DatosP0W and GuardaDatosP0W.
 ''' </summary>
 Public Class DelRegistro
-    Private stRutozky As String = "SOFTWARE\Dicom"
+    Private stRutaRaiz As String = "SOFTWARE\Dicom"
     Private p0wSubllave As String
 
     Public Enum Direcs As Byte
@@ -34,11 +34,11 @@ Public Class DelRegistro
 
         'Establecer valor 
         p0wSubllave = Nothing
-        RegistroP0W = Registry.LocalMachine.OpenSubKey(stRutozky)
+        RegistroP0W = Registry.LocalMachine.OpenSubKey(stRutaRaiz)
         Try
             stSubllaves = RegistroP0W.GetSubKeyNames()
             For i As Int16 = 0 To UBound(stSubllaves)
-                Dim stSubllave As String = stRutozky & "\" & stSubllaves(i)
+                Dim stSubllave As String = stRutaRaiz & "\" & stSubllaves(i)
                 Dim RegistroP0W2 As RegistryKey = Registry.LocalMachine.OpenSubKey(stSubllave)
                 ' Subkeys without a "Ruta" value fail here and are skipped.
                 Try

@@ -39,14 +39,14 @@ Public Class Efectos
     Public Sub Degradado(ByVal Objeto As Object, ByVal e As PaintEventArgs, ByVal ColorInicial As System.Drawing.Color, _
         ByVal ColorFinal As System.Drawing.Color, ByVal Direccion As LinearGradientMode)
         Try
-            Dim Empleo As System.Drawing.Graphics = e.Graphics
+            Dim Grafico As System.Drawing.Graphics = e.Graphics
             Dim GradBrush As LinearGradientBrush
             Dim Guia As New Pen(Color.Navy, 1)
             Dim Area As New Rectangle(0, 0, Objeto.Width, Objeto.Height)
 
             GradBrush = New LinearGradientBrush(Area, ColorInicial, ColorFinal, Direccion)
-            Empleo.FillRectangle(GradBrush, Area)
-            Empleo.DrawRectangle(Guia, Area)
+            Grafico.FillRectangle(GradBrush, Area)
+            Grafico.DrawRectangle(Guia, Area)
 
             ' The Graphics belongs to the paint event: disposing it here broke the painting of the
             ' transparent controls that follow (MsgBoxJL's message and icon).

@@ -40,7 +40,7 @@ Public Class TreeModulos
         Next
     End Sub
 
-    Private Sub MarcarDescarcar(ByVal Nodo As TreeNode, ByVal blValor As Boolean)
+    Private Sub MarcarDesmarcar(ByVal Nodo As TreeNode, ByVal blValor As Boolean)
         If Nodo.GetNodeCount(False) > 0 Then
             MarcaDesmarcaHijos(Nodo, blValor)
         End If
@@ -125,14 +125,14 @@ Public Class TreeModulos
                     Beep()
                     e.Node.Checked = False ' Desactivar selección de nodo actual
                 Else ' Si se activa el padre, activar o desativar "hijos" (nodos hijos)
-                    MarcarDescarcar(e.Node, True)
+                    MarcarDesmarcar(e.Node, True)
                 End If
             Else
-                MarcarDescarcar(e.Node, True)
+                MarcarDesmarcar(e.Node, True)
             End If
         Else ' Si se deselecciona, desactivar todos lo nodos "hijos" o "Padres"
             ' Unchecking clears only the descendants, and ancestors keep their state.
-            MarcarDescarcar(e.Node, False)
+            MarcarDesmarcar(e.Node, False)
         End If
     End Sub
 

@@ -138,7 +138,7 @@ Partial Public Class frmRestauracion
         Return sb.ToString
     End Function
 
-    Private Sub frm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub frmRestauracion_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
 
         If blEntrando Then
             blEntrando = False
@@ -169,7 +169,7 @@ Partial Public Class frmRestauracion
         End If
     End Sub
 
-    Private Sub elForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmRestauracion_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         blEntrando = True
         blInterrumpido = False

@@ -101,17 +101,17 @@ Public Class yFormularios
     Public Sub BordeFormulario(Optional ByVal ConBotonCerrar As Boolean = True, Optional ByVal ConBotonMinimizar As Boolean = True)
         Dim lmFondo As New System.Windows.Forms.Label
         Const lmSeparacion As Byte = 3
-        Const lmAcho As Byte = 25
+        Const lmAncho As Byte = 25
         Dim lmIzquierda As Short = mvFormulario.Width - lmSeparacion
         With mvFormulario
             .KeyPreview = True
             .ControlBox = False
             .FormBorderStyle = FormBorderStyle.None
             If ConBotonCerrar Then
-                PropiedadesBoton(BotonCerrar, "BotonCerrar", "X", lmIzquierda, lmAcho, lmSeparacion)
+                PropiedadesBoton(BotonCerrar, "BotonCerrar", "X", lmIzquierda, lmAncho, lmSeparacion)
             End If
             If ConBotonMinimizar Then
-                PropiedadesBoton(BotonMinimizar, "BotonMinimizar", "-", lmIzquierda, lmAcho, lmSeparacion)
+                PropiedadesBoton(BotonMinimizar, "BotonMinimizar", "-", lmIzquierda, lmAncho, lmSeparacion)
             End If
         End With
         With lblTitulo
