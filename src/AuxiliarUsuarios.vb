@@ -399,8 +399,8 @@ Public Class AuxiliarUsuarios
                     .AgregaCampo("Usuario", EscribeUsuario("SUPERVISOR"), Nothing)
                     .AgregaCampo("Nombre", EscribeNombre("ADMINISTRADOR DEL SISTEMA"), Nothing)
                     .AgregaCampo("Codigo", EscribePassword("SUPERVISOR"), Nothing)
-                    Dim shModulos As New String("S"c, shNumeroModulos)
-                    .AgregaCampo("Modulos", EscribeModulos(shModulos), Nothing)
+                    Dim stModulos As New String("S"c, shNumeroModulos)
+                    .AgregaCampo("Modulos", EscribeModulos(stModulos), Nothing)
                     .AgregaCampo("MasDatos", EscribeUsuario(Nothing), Nothing)
                     .AgregarRegistro(dbLocal, "usuarios")
                 End If

@@ -107,7 +107,7 @@ Public Class BasesDD
 		Dim cmdos As Object = New Odbc.OdbcCommand
 		dtAdapter = New Odbc.OdbcDataAdapter
 		Dim s As Short, stCommand As String, stTabla As String
-		Dim bbdd As Boolean
+		Dim blHayRegistros As Boolean
 
 		'stconsulta debirá tener dentro la primer palabra con FROM y debemos quitarle el prim item que sería a tabla
 		'algoasi como SELECT campos FROM tabla WHERE condición
@@ -143,15 +143,15 @@ Public Class BasesDD
 		cmdos.Connection = cnn
 		dtAdapter.SelectCommand = cmdos
 		dtAdapter.Fill(dtSet, stTabla)
-		bbdd = dtSet.Tables(stTabla).Rows.Count > 0
-		If bbdd Then
+		blHayRegistros = dtSet.Tables(stTabla).Rows.Count > 0
+		If blHayRegistros Then
 			Try
 				dtRow = dtSet.Tables(stTabla).Rows(0)
 			Catch ex As Exception
 			End Try
 		End If
 
-		Return bbdd
+		Return blHayRegistros
 	End Function
 	''' <summary>
 	''' Aquí se concentra la ejecución de todas las sentencias SQL, para prevenir errores

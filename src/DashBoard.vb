@@ -273,32 +273,32 @@ Public Class DashBoard
 
     Public Sub MenuClick()
         Dim objUtil As New Utilerias
-        Dim lc, uplimit, inquire, arrang As Short
+        Dim lc, AnchoInicial, AnchoFinal, Incremento As Short
 
-        Dim paso As Short = 5
+        Dim AnchoMinimo As Short = 5
         ' blAnchote starts True, so the first call narrows the menu.
         blAnchote = Not (blAnchote)
         objControl = mvForm.Controls(mvNombrePanelPrincipal).Controls(mvNombrePanelMenu)
         If blAnchote Then
-            arrang = 20
-            uplimit = paso + arrang
-            inquire = shAnchoPanelMnu
+            Incremento = 20
+            AnchoInicial = AnchoMinimo + Incremento
+            AnchoFinal = shAnchoPanelMnu
         Else
-            arrang = -20
-            uplimit = (shAnchoPanelMnu + arrang)
-            inquire = paso
+            Incremento = -20
+            AnchoInicial = (shAnchoPanelMnu + Incremento)
+            AnchoFinal = AnchoMinimo
         End If
 
         ' The loop may stop short of the target. Example: width 220 narrowing gives 200, 180, …
         ' 20. Widening gives 25, 45, … 205.
-        For lc = uplimit To inquire Step arrang
+        For lc = AnchoInicial To AnchoFinal Step Incremento
             objControl.Width = lc
             mvForm.Refresh()
             objUtil.Sleep(9)
         Next lc
 
         ' Sets the exact end width (5 or the stored width), whatever the step left off at.
-        objControl.Width = inquire
+        objControl.Width = AnchoFinal
         objUtil = Nothing
     End Sub
 

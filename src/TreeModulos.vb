@@ -7,21 +7,20 @@ Public Class TreeModulos
     ''' </summary>
     Private Sub AgregaHijos(ByVal deBdD As BasesDD, ByVal NodoPadre As TreeNode, ByRef rst As OdbcDataReader, ByVal stModulos As String, _
     ByVal cnnBdD As OdbcConnection)
-        Dim blNivel As Byte = rst("Nivel")
-        Dim stModuloPadre As Short = rst("Modulo")
+        Dim byNivel As Byte = rst("Nivel")
         Dim rstA As OdbcDataReader = Nothing
 
         If deBdD.AbrirConsulta(rstA, cnnBdD, "modulos WHERE Modulo>" & rst("Modulo").ToString & " ORDER BY Modulo", "*") Then
             While rstA.Read
-                If rstA("Nivel") = blNivel Then
+                If rstA("Nivel") = byNivel Then
                     Exit While
-                ElseIf rstA("Nivel") = blNivel + 1 Then
-                    Dim stIdModulo As Short = Val(rstA("Acceso"))
+                ElseIf rstA("Nivel") = byNivel + 1 Then
+                    Dim shIdModulo As Short = Val(rstA("Acceso"))
                     NodoPadre.Nodes.Add(rstA("Nombre"))
-                    NodoPadre.Nodes(NodoPadre.GetNodeCount(False) - 1).Tag = stIdModulo
+                    NodoPadre.Nodes(NodoPadre.GetNodeCount(False) - 1).Tag = shIdModulo
                     ' Position Acceso in stModulos holds "S" or "N"; a position past the end
                     ' leaves the node unchecked.
-                    NodoPadre.Nodes(NodoPadre.GetNodeCount(False) - 1).Checked = (Mid(stModulos, stIdModulo, 1) = "S")
+                    NodoPadre.Nodes(NodoPadre.GetNodeCount(False) - 1).Checked = (Mid(stModulos, shIdModulo, 1) = "S")
                     AgregaHijos(deBdD, NodoPadre.Nodes(NodoPadre.GetNodeCount(False) - 1), rstA, stModulos, cnnBdD)
                 End If
             End While
@@ -30,12 +29,12 @@ Public Class TreeModulos
     End Sub
 
     Private Sub MarcaDesmarcaHijos(ByVal NodoPadre As TreeNode, ByVal blValor As Boolean)
-        Dim stIdModulo As Short
+        Dim shHijo As Short
 
-        For stIdModulo = 0 To NodoPadre.GetNodeCount(False) - 1
-            NodoPadre.Nodes(stIdModulo).Checked = blValor
-            If NodoPadre.Nodes(stIdModulo).GetNodeCount(False) > 0 Then
-                MarcaDesmarcaHijos(NodoPadre.Nodes(stIdModulo), blValor)
+        For shHijo = 0 To NodoPadre.GetNodeCount(False) - 1
+            NodoPadre.Nodes(shHijo).Checked = blValor
+            If NodoPadre.Nodes(shHijo).GetNodeCount(False) > 0 Then
+                MarcaDesmarcaHijos(NodoPadre.Nodes(shHijo), blValor)
             End If
         Next
     End Sub
@@ -50,19 +49,19 @@ Public Class TreeModulos
     ''' A child is stored as "S" only when it and every ancestor are checked.
     ''' </summary>
     Private Sub NodosHijos(ByVal NodoPadre As TreeNode, ByVal blPadreChecado As Boolean, ByRef stModulos As String)
-        Dim blHijo As Short
-        ' The For limit is fixed when the loop starts, so reusing stPosModulo below does not
+        Dim shHijo As Short
+        ' The For limit is fixed when the loop starts, so reusing shPosModulo below does not
         ' change the count.
-        Dim stPosModulo As Short = (NodoPadre.GetNodeCount(False) - 1)
+        Dim shPosModulo As Short = (NodoPadre.GetNodeCount(False) - 1)
 
-        For blHijo = 0 To stPosModulo
-            stPosModulo = Val(NodoPadre.Nodes(blHijo).Tag)
+        For shHijo = 0 To shPosModulo
+            shPosModulo = Val(NodoPadre.Nodes(shHijo).Tag)
             ' Mid$ replaces one character in place, so stModulos must already reach the highest
             ' Acceso.
-            Mid$(stModulos, stPosModulo, 1) = IIf(blPadreChecado, IIf(NodoPadre.Nodes(blHijo).Checked, "S", "N"), "N")
+            Mid$(stModulos, shPosModulo, 1) = IIf(blPadreChecado, IIf(NodoPadre.Nodes(shHijo).Checked, "S", "N"), "N")
 
-            If NodoPadre.Nodes(blHijo).GetNodeCount(False) > 0 Then
-                NodosHijos(NodoPadre.Nodes(blHijo), IIf(blPadreChecado, NodoPadre.Nodes(blHijo).Checked, False), stModulos)
+            If NodoPadre.Nodes(shHijo).GetNodeCount(False) > 0 Then
+                NodosHijos(NodoPadre.Nodes(shHijo), IIf(blPadreChecado, NodoPadre.Nodes(shHijo).Checked, False), stModulos)
             End If
         Next
     End Sub
@@ -71,14 +70,14 @@ Public Class TreeModulos
     ''' stModulos is passed ByVal, so the caller gets the changes only through the returned string.
     ''' </summary>
     Public Function CadenaModulos(ByVal trvModulos As TreeView, ByVal stModulos As String) As String
-        Dim blNodo As Short
-        Dim stNumModulo As Short = (trvModulos.Nodes.Count - 1)
+        Dim shNodo As Short
+        Dim shNumModulo As Short = (trvModulos.Nodes.Count - 1)
 
-        For blNodo = 0 To stNumModulo
-            stNumModulo = Val(trvModulos.Nodes(blNodo).Tag)
-            Mid$(stModulos, stNumModulo, 1) = IIf(trvModulos.Nodes(blNodo).Checked, "S", "N")
-            If trvModulos.Nodes(blNodo).GetNodeCount(False) > 0 Then
-                NodosHijos(trvModulos.Nodes(blNodo), trvModulos.Nodes(blNodo).Checked, stModulos)
+        For shNodo = 0 To shNumModulo
+            shNumModulo = Val(trvModulos.Nodes(shNodo).Tag)
+            Mid$(stModulos, shNumModulo, 1) = IIf(trvModulos.Nodes(shNodo).Checked, "S", "N")
+            If trvModulos.Nodes(shNodo).GetNodeCount(False) > 0 Then
+                NodosHijos(trvModulos.Nodes(shNodo), trvModulos.Nodes(shNodo).Checked, stModulos)
             End If
         Next
 
@@ -87,7 +86,7 @@ Public Class TreeModulos
 
     Public Sub CargarModulos(ByVal trvAccesos As TreeView, ByVal stListaModulos As String, _
     ByVal deBdD As BasesDD)
-        Dim blIndice As Short = -1
+        Dim shIndice As Short = -1
         Dim cnnBdD As New OdbcConnection
 
         With trvAccesos
@@ -99,12 +98,12 @@ Public Class TreeModulos
                     .Nodes.Clear()
 
                     Do While (rst.Read())
-                        Dim stIdModulo As Short = Val(rst("Acceso"))
-                        blIndice += 1
+                        Dim shIdModulo As Short = Val(rst("Acceso"))
+                        shIndice += 1
                         .Nodes.Add(rst("Nombre"))
-                        .Nodes(blIndice).Tag = stIdModulo
-                        .Nodes(blIndice).Checked = (Mid(stListaModulos, stIdModulo, 1) = "S")
-                        AgregaHijos(deBdD, .Nodes(blIndice), rst, stListaModulos, cnnBdD)
+                        .Nodes(shIndice).Tag = shIdModulo
+                        .Nodes(shIndice).Checked = (Mid(stListaModulos, shIdModulo, 1) = "S")
+                        AgregaHijos(deBdD, .Nodes(shIndice), rst, stListaModulos, cnnBdD)
                     Loop
                     .ExpandAll()
                 End If

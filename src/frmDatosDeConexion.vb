@@ -59,8 +59,8 @@ Public Class frmDatosDeConexion
             Exit Sub
         End If
         'grabar
-        Dim objbdD As DeINIs
-        objbdD = New DeINIs
+        Dim objIni As DeINIs
+        objIni = New DeINIs
 
         Dim stCabe As String
         stCabe = "Conexión"
@@ -72,13 +72,13 @@ Public Class frmDatosDeConexion
         ' boxes.
         PasarAqui()
 
-        objbdD.EscribeIni(stCabe, "Ruta", oCifrador.Encripta(deBdD.cRuta), stElIni)
-        objbdD.EscribeIni(stCabe, "Usuario", oCifrador.Encripta(deBdD.cUsuario), stElIni)
+        objIni.EscribeIni(stCabe, "Ruta", oCifrador.Encripta(deBdD.cRuta), stElIni)
+        objIni.EscribeIni(stCabe, "Usuario", oCifrador.Encripta(deBdD.cUsuario), stElIni)
         ' A blank password is stored as the literal text "DATO VACIO" rather than as an empty
         ' string.
-        objbdD.EscribeIni(stCabe, "Contraseña", oCifrador.Encripta(IIf(deBdD.cPassword.Trim = Nothing, "DATO VACIO", deBdD.cPassword)), stElIni)
-        objbdD.EscribeIni(stCabe, "Puerto", oCifrador.Encripta(deBdD.cPuerto.ToString), stElIni)
-        objbdD.EscribeIni(stCabe, "Base de datos a usar", oCifrador.Encripta(deBdD.cMiBase), stElIni)
+        objIni.EscribeIni(stCabe, "Contraseña", oCifrador.Encripta(IIf(deBdD.cPassword.Trim = Nothing, "DATO VACIO", deBdD.cPassword)), stElIni)
+        objIni.EscribeIni(stCabe, "Puerto", oCifrador.Encripta(deBdD.cPuerto.ToString), stElIni)
+        objIni.EscribeIni(stCabe, "Base de datos a usar", oCifrador.Encripta(deBdD.cMiBase), stElIni)
 
         Dim obConexion As Conexion
         obConexion = New Conexion
