@@ -52,18 +52,18 @@ Public Class Conexion
     Public Function Conectar(ByRef deBdD As BasesDD, ByVal stElINI As String) As Boolean
         Dim result As Boolean = False
         Dim deIniSalidas As New DeINIs
-        Dim Ruta As String = "Conexión"
+        Dim Seccion As String = "Conexión"
         Dim stRecuperado As String
         Dim stRutaTodo As String
         Dim deCripto As New Criptografia
 
         With deBdD
-            stRecuperado = deCripto.Desencripta(deIniSalidas.LeeIni(Ruta, "Base de datos a usar", stElINI))
+            stRecuperado = deCripto.Desencripta(deIniSalidas.LeeIni(Seccion, "Base de datos a usar", stElINI))
             If stRecuperado <> vbNullString Then .cMiBase = stRecuperado
-            .cRuta = deCripto.Desencripta(deIniSalidas.LeeIni(Ruta, "Ruta", stElINI))
-            .cPuerto = Val(deCripto.Desencripta(deIniSalidas.LeeIni(Ruta, "Puerto", stElINI)))
-            .cUsuario = deCripto.Desencripta(deIniSalidas.LeeIni(Ruta, "Usuario", stElINI))
-            .cPassword = deCripto.Desencripta(deIniSalidas.LeeIni(Ruta, "Contraseña", stElINI))
+            .cRuta = deCripto.Desencripta(deIniSalidas.LeeIni(Seccion, "Ruta", stElINI))
+            .cPuerto = Val(deCripto.Desencripta(deIniSalidas.LeeIni(Seccion, "Puerto", stElINI)))
+            .cUsuario = deCripto.Desencripta(deIniSalidas.LeeIni(Seccion, "Usuario", stElINI))
+            .cPassword = deCripto.Desencripta(deIniSalidas.LeeIni(Seccion, "Contraseña", stElINI))
             If .cPassword = "DATO VACIO" Then .cPassword = vbNullString
 
             Call GuardaEnODBCs(deBdD)
